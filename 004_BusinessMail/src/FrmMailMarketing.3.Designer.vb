@@ -1,0 +1,53 @@
+Partial Class FrmMailMarketing
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents BtnSendMail As System.Windows.Forms.Button
+    Friend WithEvents TxtSubjectMail As System.Windows.Forms.TextBox
+    Friend WithEvents LblNumeroMailDestinazione As System.Windows.Forms.Label
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents LblNumeroDestinatari As System.Windows.Forms.Label
+    Friend WithEvents LblNomeTemplate As System.Windows.Forms.Label
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents CheckedListBox1 As System.Windows.Forms.CheckedListBox
+    Friend WithEvents TextBox4 As System.Windows.Forms.TextBox
+    Friend WithEvents RichTextBox1 As System.Windows.Forms.RichTextBox
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents GroupBoxResultInvio As System.Windows.Forms.GroupBox
+    Friend WithEvents LblPassaggio4 As System.Windows.Forms.Label
+    Friend WithEvents LblPassaggio3 As System.Windows.Forms.Label
+    Friend WithEvents LblPassaggio1 As System.Windows.Forms.Label
+    Friend WithEvents LblPassaggio2 As System.Windows.Forms.Label
+    Friend WithEvents PictureOK As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureKO As System.Windows.Forms.PictureBox
+    Friend WithEvents LinkDetail As System.Windows.Forms.LinkLabel
+    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents BtnMenuClose As System.Windows.Forms.Button
+    Friend WithEvents LblLoadDefaultParameters As System.Windows.Forms.Label
+    Friend WithEvents BtnMenuConsole As System.Windows.Forms.Button
+    Friend WithEvents BtnReloadTemplate As System.Windows.Forms.Button
+    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents LblAlert As System.Windows.Forms.Label
+    Friend WithEvents LblAlertFiltri As System.Windows.Forms.Label
+    Friend WithEvents LblPublicLink As System.Windows.Forms.Label
+    Friend WithEvents TxtPublicLink As System.Windows.Forms.TextBox
+    Friend WithEvents WBLinkFacebook As System.Windows.Forms.WebBrowser
+    Friend WithEvents BtnShareLink As System.Windows.Forms.Button
+    Friend WithEvents BtnParametriLite As System.Windows.Forms.Button
+    Private WithEvents ShapeContainer1 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
+    Private WithEvents ShapeContainer2 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
+    Private WithEvents ShapeContainer3 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
+    Friend WithEvents CmbListNews As System.Windows.Forms.ComboBox
+    Friend WithEvents LblListNews As System.Windows.Forms.Label
+    Friend WithEvents LineShape1 As Microsoft.VisualBasic.PowerPacks.LineShape
+    Friend WithEvents LineShape2 As Microsoft.VisualBasic.PowerPacks.LineShape
+    Friend WithEvents LineShape4 As Microsoft.VisualBasic.PowerPacks.LineShape
+    Friend WithEvents LineShape3 As Microsoft.VisualBasic.PowerPacks.LineShape
+End Class

@@ -1,0 +1,35 @@
+''' <summary>
+''' Name/value pair of a settings key. ToString gives "Nome = Valore", for example "Server = mail".
+''' </summary>
+Public Class clsChiaveIni
+    Private m_nome As String
+    Private m_valore As String
+
+    Public Property Nome() As String
+        Get
+            Return m_nome
+        End Get
+        Set(ByVal value As String)
+            m_nome = value
+        End Set
+    End Property
+
+    Public Property Valore() As String
+        Get
+            Return m_valore
+        End Get
+        Set(ByVal value As String)
+            m_valore = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal nomeChiave As String, ByVal valoreChiave As String)
+        m_nome = nomeChiave
+        m_valore = valoreChiave
+    End Sub
+
+    Public Overrides Function ToString() As String
+        Return m_nome & " = " & m_valore
+    End Function
+
+End Class

@@ -1,0 +1,19 @@
+using System.Windows;
+using System.Windows.Controls;
+
+namespace TelmeRen
+{
+    /// <summary>
+    /// Logica di interazione per CStat.xaml
+    /// </summary>
+    public partial class CStat : UserControl
+    {
+        /// <summary>
+        /// The code-behind holds no logic, and its layout is an empty grid.
+        /// </summary>
+        public CStat()
+        {
+            InitializeComponent();
+        }
+    }
+}

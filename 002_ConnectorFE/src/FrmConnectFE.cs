@@ -875,7 +875,7 @@ namespace ConnectorFE
                                             ////CHIAMATA SERVIZIO PER INVIO FATTURE-Fine
                                             Uri = _objNetData._mainUri + "E-Billing/info/primo/" + PrimoParser.DatiAzienda.IDAzienda + "/" + PrimoParser.DatiAzienda.IDAzienda;
                                             objRep = _objNetData.CallAPI_SendData(TMP_Json, Uri, PrimoParser.DatiAzienda.AZWToken, "", "company", "POST", false);
-                                            // "OK" records state 3 and "403" records state 116.
+                                            // "OK" records state 3 and "Forbidden" (403) records state 116.
                                             // Any other response records nothing for this invoice.
                                             if (objRep[2] == "OK")
                                             {
@@ -894,7 +894,7 @@ namespace ConnectorFE
 
                                                 Log.Write(null, false, false, "Documento Seriale -" + IDInvoiceTEST.ToString() + "- inviato correttamente.", "< EXPORT DOC >");
                                             }
-                                            else if (objRep[2] == "403")
+                                            else if (objRep[2] == "Forbidden")
                                             {
                                                 if (newStateItem == null)
                                                     newStateItem = new objINVOICE();
@@ -1092,6 +1092,9 @@ namespace ConnectorFE
                                         #endregion
 
                                         #region DATI TRASPORTO (per T P I)
+                                        if (Body_DatiGenerali_DatiTrasporto == null)
+                                            Body_DatiGenerali_DatiTrasporto = new DatiGenerali_DatiTrasporto();
+
                                         Body_DatiGenerali_DatiTrasporto.MezzoTrasporto = null; //opzional
                                         Body_DatiGenerali_DatiTrasporto.CausaleTrasporto = null; //opzional
                                         Body_DatiGenerali_DatiTrasporto.NumeroColli = null; //opzional
@@ -1477,6 +1480,9 @@ namespace ConnectorFE
                                         }
                                         RateData.Dispose();
 
+                                        if (Body_InvoiceBody_DatiPagamento == null)
+                                            Body_InvoiceBody_DatiPagamento = new InvoiceBody_DatiPagamento();
+
                                         //composizione who is pagamenti
                                         //il nodo di pagamento di dPag <-> dGen è unico e non un blocco
                                         Body_InvoiceBody_DatiPagamento.Pagamento_Dettaglio = Body_DatiPagamento_ListDettaglio;
@@ -1551,7 +1557,7 @@ namespace ConnectorFE
                                         _ParserDb.listInvoiceTOUpdate.Add(newStateItem);
                                         newStateItem = null;
                                     }
-                                    else if (objRep[2] == "403")
+                                    else if (objRep[2] == "Forbidden")
                                     {
                                         if (newStateItem == null)
                                             newStateItem = new objINVOICE();

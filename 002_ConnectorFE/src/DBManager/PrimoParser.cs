@@ -583,12 +583,12 @@ namespace ConnectorFE.DBManager
 
                 //***** DatiTrasmissione *****//
                 jsonWriter.WritePropertyName("DatiTrasmissione");
+                jsonWriter.WriteStartObject();
 
 
                 //***** IdTrasmittente *****//
                 if (pInvoiceHeader.DatiTrasmissione.IDTrasmittente_Type.Trasmittente_IDCodice.Length > 0)
                 {
-                    jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("IdTrasmittente");
                     jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("IdPaese");
@@ -673,12 +673,12 @@ namespace ConnectorFE.DBManager
 
                 //***** DatiAnagrafici *****//
                 jsonWriter.WritePropertyName("DatiAnagrafici");
+                jsonWriter.WriteStartObject();
 
 
                 //***** IdFiscaleIVA *****//
                 if (pInvoiceHeader.CedentePrestatore.DatiAnagrafici_CedentePrestatore.IDCodice.Length > 0)
                 {
-                    jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("IdFiscaleIVA");
                     jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("IdPaese");

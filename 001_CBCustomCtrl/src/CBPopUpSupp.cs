@@ -64,6 +64,8 @@ namespace CBCustomCtrl
                 // The handler is attached before ShowDialog, because ShowDialog blocks until the
                 // window closes.
                 m_cMyPopUp.m_cStoryBoard.Completed += new EventHandler(m_cStoryBoard_Completed);
+                // The storyboard starts once the window shows; its end closes the window.
+                m_WincPopUp.Loaded += delegate { m_cMyPopUp.m_cStoryBoard.Begin(m_cMyPopUp); };
 
                 m_cMyPopUp.m_cLblHeader.Text = csHeader;
                 m_cMyPopUp.m_cLblMessage.Text = csMess;

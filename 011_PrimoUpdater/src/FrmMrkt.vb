@@ -195,6 +195,8 @@ Public Class FrmMrkt
         If tmp = "next" Then
             GetNextImage()
         ElseIf tmp = "prev" Then
+            ' One back, round from the first to the last: GetNextImage adds one to the index.
+            ClassCustomer.imageIndexMkt = (ClassCustomer.imageIndexMkt + ClassCustomer.imagesMkt.Count - 1) Mod Math.Max(ClassCustomer.imagesMkt.Count, 1) - 1
             GetNextImage()
         End If
 
@@ -239,9 +241,9 @@ Public Class FrmMrkt
         Try
 
 
-            ' PBEnable and PBNotEnable hold 11 slots (0 to 10), so the index is never advanced
-            ' past 10.
-            If ClassCustomer.imageIndexMkt < 10 Then
+            ' PBEnable and PBNotEnable hold 11 slots (0 to 10); past the last image the index
+            ' goes round below.
+            If ClassCustomer.imageIndexMkt < 11 Then
 
                 ClassCustomer.imageIndexMkt += 1
 

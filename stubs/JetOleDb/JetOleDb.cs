@@ -1,7 +1,7 @@
 // Stand-in for the Microsoft Jet OLE DB 4.0 provider (System.Data.OleDb with Provider=Microsoft.Jet.OLEDB.4.0),
 // which mono lacks ("OleDb is not implemented"). The classes sit in the GLOBAL namespace, so the parts' code that
-// names OleDbConnection etc. under "using System.Data.OleDb" binds to them unchanged; OleDbType and OleDbSchemaGuid
-// stay the real ones of System.Data. The Data Source of the Jet connection string is opened as an SQLite file
+// names OleDbConnection etc. under "using System.Data.OleDb" binds to them unchanged; OleDbType stays the real one of
+// System.Data, OleDbSchemaGuid is declared here too because mono's holds only empty GUIDs. The Data Source of the Jet connection string is opened as an SQLite file
 // through Mono.Data.Sqlite; the Jet SQL is turned into SQLite SQL by JetSql.cs, and values come back typed after the
 // declared column types as Jet gives them. Only the members the parts call.
 using System;
@@ -14,6 +14,16 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using Mono.Data.Sqlite;
+
+// The OLE DB schema rowset GUIDs that the parts ask GetOleDbSchemaTable for.
+public static class OleDbSchemaGuid
+{
+    public static readonly Guid Tables = new Guid("c8b52229-5cf3-11ce-ade5-00aa0044773d");
+    public static readonly Guid Columns = new Guid("c8b52214-5cf3-11ce-ade5-00aa0044773d");
+    public static readonly Guid Indexes = new Guid("c8b5221e-5cf3-11ce-ade5-00aa0044773d");
+    public static readonly Guid Primary_Keys = new Guid("c8b5222c-5cf3-11ce-ade5-00aa0044773d");
+    public static readonly Guid Procedures = new Guid("c8b52224-5cf3-11ce-ade5-00aa0044773d");
+}
 
 public sealed class OleDbException : DbException
 {
@@ -80,6 +90,18 @@ public sealed class OleDbConnection : DbConnection
     {
         if (conn == null) throw new InvalidOperationException("The connection is closed.");
         return JetSql.SchemaTable(conn, schema, restrictions ?? new object[0]);
+    }
+
+    public override DataTable GetSchema(string collectionName) => GetSchema(collectionName, null);
+    public override DataTable GetSchema(string collectionName, string[] restrictionValues)
+    {
+        switch (collectionName.ToUpperInvariant())
+        {
+            case "TABLES": return GetOleDbSchemaTable(OleDbSchemaGuid.Tables, restrictionValues);
+            case "COLUMNS": return GetOleDbSchemaTable(OleDbSchemaGuid.Columns, restrictionValues);
+            case "INDEXES": return GetOleDbSchemaTable(OleDbSchemaGuid.Indexes, restrictionValues);
+            default: throw new NotSupportedException("The schema collection " + collectionName + " is not supported by this stand-in.");
+        }
     }
 
     protected override void Dispose(bool disposing) { if (disposing) Close(); base.Dispose(disposing); }

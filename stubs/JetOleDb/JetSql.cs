@@ -83,13 +83,29 @@ static class JetSql
                 else if (u == "DELETE" && IsOp(t, Next(t, i), "*")) t[Next(t, i)] = new Tok(' ', "");
                 else if (Functions.TryGetValue(u, out var f) && IsOp(t, Next(t, i), "(") && !IsOp(t, Prev(t, i), ".")) t[i] = new Tok('i', f);
             }
-            else if (k.K == 'o' && k.S == "&") t[i] = new Tok('o', "||");
             else if (k.K == 'o' && k.S == "+" && (t[Math.Max(Prev(t, i), 0)].K == 's' || (Next(t, i) < t.Count && t[Next(t, i)].K == 's'))) t[i] = new Tok('o', "||");
         }
         // a bare name alone in an INSERT's VALUES list is unknown to Jet, which takes it as a parameter
         for (int i = 0, v = -1; i < t.Count; i++)
             if (Is(t, i, "VALUES")) v = i;
             else if (v >= 0 && t[i].K == 'i' && !Is(t, i, "NULL") && (IsOp(t, Prev(t, i), "(") || IsOp(t, Prev(t, i), ",")) && (IsOp(t, Next(t, i), ",") || IsOp(t, Next(t, i), ")"))) t[i] = new Tok('p', "?");
+        // a & b: Jet joins text after the arithmetic and takes Null as "": (IFNULL((a),'') || IFNULL((b),''))
+        for (int i = 0; i < t.Count; i++)
+        {
+            if (!IsOp(t, i, "&")) continue;
+            int left = Operand(t, i, -1), end = i;
+            var amps = new List<int> { i };
+            while (true)
+            {
+                int right = Operand(t, end, 1);
+                if (!IsOp(t, right, "&")) { end = right; break; }
+                amps.Add(right); end = right;
+            }
+            t.Insert(end, new Tok('x', "),''))"));
+            for (int a = amps.Count - 1; a >= 0; a--) t[amps[a]] = new Tok('x', "),'') || IFNULL((");
+            t.Insert(left + 1, new Tok('x', "(IFNULL(("));
+            i = end + 1;
+        }
         // TOP n -> LIMIT n at the end of its SELECT (last SELECT first, so inner ones are done before outer ones)
         for (int i = t.Count - 1; i >= 0; i--)
         {
@@ -164,6 +180,28 @@ static class JetSql
                 else if (IsOp(t, q, "(") && depth-- == 0) { if (Is(t, Next(t, q), "SELECT") && (Prev(t, q) < 0 || Is(t, Prev(t, q), "UNION") || Is(t, Prev(t, q), "ALL"))) t[q] = new Tok('o', "SELECT * FROM ("); break; }
         }
         return string.Concat(t.Select(x => x.S));
+    }
+
+    static readonly HashSet<string> Boundaries = new HashSet<string>(StringComparer.OrdinalIgnoreCase)
+    {
+        "AND", "OR", "NOT", "AS", "FROM", "WHERE", "SELECT", "THEN", "ELSE", "WHEN", "END", "CASE", "LIKE", "IS", "BETWEEN", "IN",
+        "ORDER", "GROUP", "BY", "HAVING", "ON", "SET", "VALUES", "INTO", "DISTINCT", "ASC", "DESC", "UNION", "JOIN", "INNER", "LEFT", "OUTER",
+    };
+
+    // the token just past the operand of & that starts beside token i, going left (dir -1) or right (dir 1)
+    static int Operand(List<Tok> t, int i, int dir)
+    {
+        int depth = 0, k = i + dir;
+        for (; k >= 0 && k < t.Count; k += dir)
+        {
+            var x = t[k];
+            bool open = IsOp(t, k, dir > 0 ? "(" : ")"), close = IsOp(t, k, dir > 0 ? ")" : "(");
+            if (open) depth++;
+            else if (close) { if (depth == 0) break; depth--; }
+            else if (depth == 0 && (IsOp(t, k, "&") || IsOp(t, k, ",") || IsOp(t, k, ";") || (x.K == 'o' && "=<>!".Contains(x.S[0]))
+                     || (x.K == 'i' && Boundaries.Contains(x.S)))) break;
+        }
+        return k;
     }
 
     static int EndOfSelect(List<Tok> t, int i)
@@ -265,6 +303,7 @@ static class JetSql
     {
         string R(int i) => i < r.Length && r[i] != null && !(r[i] is DBNull) ? Convert.ToString(r[i]) : null;
         var result = new DataTable(schema.ToString());
+        int tableAt = schema == OleDbSchemaGuid.Indexes ? 4 : 2; // restrictions: Indexes {catalog, schema, index, type, table}, the others {catalog, schema, table, ...}
         DataTable Query(string sql)
         {
             var dt = new DataTable();
@@ -273,7 +312,7 @@ static class JetSql
         }
         var tables = Query("SELECT name, type FROM sqlite_master WHERE type IN ('table','view') ORDER BY name").Rows.Cast<DataRow>()
             .Select(x => new { Name = (string)x["name"], Type = (string)x["type"] })
-            .Where(x => R(2) == null || string.Equals(x.Name, R(2), StringComparison.OrdinalIgnoreCase)).ToList();
+            .Where(x => R(tableAt) == null || string.Equals(x.Name, R(tableAt), StringComparison.OrdinalIgnoreCase)).ToList();
         if (schema == OleDbSchemaGuid.Tables)
         {
             foreach (var n in new[] { "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "TABLE_GUID", "DESCRIPTION", "TABLE_PROPID" }) result.Columns.Add(n, typeof(string));

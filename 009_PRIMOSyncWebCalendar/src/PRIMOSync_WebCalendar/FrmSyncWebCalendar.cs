@@ -301,7 +301,7 @@ namespace PRIMOSync_WebCalendar
                             Program.CountExecuteBillHistory = 0;
                         }
 
-                        Program.CountExecuteBillHistory = Program.CountExecuteBillHistory + 1;
+                        Program.CountExecuteBillHistory = (byte)(Program.CountExecuteBillHistory + 1);
                     }
                     else
                     {
@@ -451,7 +451,7 @@ namespace PRIMOSync_WebCalendar
 
         private void picExpandMenu_Click(object sender, EventArgs e)
         {
-            panelMainMenu.Size = new System.Drawing.Size(10, panelMainMenu.Size.Height);
+            panelMainMenu.Size = new System.Drawing.Size(162, panelMainMenu.Size.Height);
             lblLineUp.Size = new System.Drawing.Size(panelMainMenu.Size.Width - 12, lblLineUp.Size.Height);
             lblLineDown.Size = lblLineUp.Size;
         }
@@ -888,6 +888,7 @@ namespace PRIMOSync_WebCalendar
                     {
                         foreach (DataRow dr in dt.Rows)
                         {
+                            lAvailableForBooking = true;
                             if ((dr["AvailableForBooking"] != DBNull.Value) && ((byte)dr["AvailableForBooking"] == 1))
                             {
                                 lAvailableForBooking = false;
@@ -1269,6 +1270,8 @@ namespace PRIMOSync_WebCalendar
                                 dtPrepaidSub = new DataTable();
                             }
 
+                            _objPrepPaid = new List<PRIMOSync_WebCalendar.DBManager.CustomersPrepaid>();
+                            _objSubscription = new List<PRIMOSync_WebCalendar.DBManager.CustomersSubscription>();
                             dtPrepaidSub = _ParserDb.GetDataForJson("ABBPRE_ATTIVI", currentSyncDateTime, (string)dr["customers_id"]);
                             if (dtPrepaidSub.Rows.Count > 0)
                             {
@@ -1909,7 +1912,7 @@ namespace PRIMOSync_WebCalendar
                     _resultRequest.Add(errorMessage);
                 }
 
-                LastHourKnock = DateTime.Now.AddMinutes(60);
+                LastHourKnock = DateTime.Now;
             }
             else //Non eseguo call
             {

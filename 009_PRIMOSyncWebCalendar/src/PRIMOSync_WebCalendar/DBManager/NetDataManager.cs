@@ -5,7 +5,6 @@ using System.Linq;
 using System.Net.Http;
 using System.Text;
 using PRIMOSync_WebCalendar.Utils.Lib;
-using PRIMOSync_WebCalendar.Classi;
 using System.Net;
 
 namespace PRIMOSync_WebCalendar.DBManager

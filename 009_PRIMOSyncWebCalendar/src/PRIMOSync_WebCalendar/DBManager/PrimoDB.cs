@@ -6,7 +6,6 @@ using System.Security.Cryptography;
 using System.Runtime.Serialization.Json;
 using System.Net.NetworkInformation;
 using Newtonsoft.Json;
-using PRIMOSync_WebCalendar.Classi;
 using System.Security.Cryptography.X509Certificates;
 
 namespace PRIMOSync_WebCalendar.DBManager

@@ -1,14 +1,13 @@
+using System.Data.OleDb;
 namespace PRIMOSync_WebCalendar.DBManager 
 {
     using System;
     using System.Linq;
     using System.Collections.Generic;
     using System.Data;
-    using System.Data.OleDb;
     using System.Data.SqlClient;
 
 
-    using PRIMO4SyncWeb_Calendar;
     using PRIMOGetWeb.DBManager;
 
     using PRIMOSync_WebCalendar.Utils.Lib;

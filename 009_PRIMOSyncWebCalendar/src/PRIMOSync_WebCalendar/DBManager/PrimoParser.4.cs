@@ -1,8 +1,8 @@
+using System.Data.OleDb;
 using System;
 using System.Data;
 using System.Data.SqlClient;
 
-using PRIMOSync_WebCalendar.Utils.Core;
 using PRIMOSync_WebCalendar.Utils.Lib;
 
 namespace PRIMOSync_WebCalendar.DBManager
@@ -105,7 +105,7 @@ namespace PRIMOSync_WebCalendar.DBManager
         /// operator's rows are merged into one table. An exception stops the loop, and the rows
         /// merged so far are returned.
         /// </summary>
-        public DataTable GetDataTurni(DataTable pDTOrigine, bool pExtractException)
+        public DataTable GetDataTurni(DataTable pDTOrigine, bool pExtractException = false)
         {
             DataTable _dtturni = new DataTable(!pExtractException ? "TURNI" : "EXCEP_TURNI");
             DataTable _dttmpturni = new DataTable();
@@ -153,7 +153,7 @@ namespace PRIMOSync_WebCalendar.DBManager
         }
 
         // funzione per estrarre le eccezioni turno
-        public DataTable GetPlanExcepTurni(System.Data.OleDb.OleDbConnection pConnessDB, int pIDOperatore, string pDtaStart)
+        public DataTable GetPlanExcepTurni(OleDbConnection pConnessDB, int pIDOperatore, string pDtaStart)
         {
             // Returns one row per shift change (TAB_VARTUR) and per permit (TAB_PERME) for the
             // operator, dated on or after pDtaStart. The 14 columns mirror the first 14 of the
@@ -199,8 +199,8 @@ namespace PRIMOSync_WebCalendar.DBManager
                                                 "" + lastAzienda + "TAB_PERME.TPMIN__A AS MIN1_A, 0 AS ORA2DA, 0 AS MIN2DA, 0 AS ORA2_A, 0 AS MIN2_A,  " +
                                                 "0 AS FLRIPO, 1 AS PERMESSO FROM " + lastAzienda + "TAB_PERME  WHERE (" + lastAzienda + "TAB_PERME.TPCODOPE = " + pIDOperatore + ") AND (" + lastAzienda + "TAB_PERME.TPDATPER >= # " + _dtastring + "#)) ";
 
-                System.Data.OleDb.OleDbCommand cmdSel = new System.Data.OleDb.OleDbCommand();
-                System.Data.OleDb.OleDbDataReader drdata = null;
+                OleDbCommand cmdSel = new OleDbCommand();
+                OleDbDataReader drdata = null;
 
                 cmdSel.CommandText = _sSQLTmp;
                 cmdSel.Connection = pConnessDB;
@@ -485,7 +485,7 @@ namespace PRIMOSync_WebCalendar.DBManager
         }
 
         // funzione per estrarre il planning turni
-        public DataTable GetPlanTurni(System.Data.OleDb.OleDbConnection pConnDB, int pIDOperatore, string pDtaStart)
+        public DataTable GetPlanTurni(OleDbConnection pConnDB, int pIDOperatore, string pDtaStart)
         {
             // Returns the operator's assigned shifts whose assignment period ends on or after
             // pDtaStart, with one row per day position (T2ROWNUM) of each shift. It adds
@@ -539,8 +539,8 @@ namespace PRIMOSync_WebCalendar.DBManager
                                         "WHERE (" + lastAzienda + "OPER_TURN.OTCODOPE = " + pIDOperatore + " )  AND (" + lastAzienda + "OPER_TURN.OTDAT__A >= #" + _dtastring + "#)  " +
                                         "ORDER BY " + lastAzienda + "OPER_TURN.OTDAT_DA, " + lastAzienda + "TAB_TURNI_DETT.T2CODICE," + lastAzienda + "TAB_TURNI_DETT.T2ROWNUM";
 
-                System.Data.OleDb.OleDbCommand cmdSel = new System.Data.OleDb.OleDbCommand();
-                System.Data.OleDb.OleDbDataReader drdata = null;
+                OleDbCommand cmdSel = new OleDbCommand();
+                OleDbDataReader drdata = null;
 
                 cmdSel.CommandText = _sSQLTmp;
                 cmdSel.Connection = pConnDB;

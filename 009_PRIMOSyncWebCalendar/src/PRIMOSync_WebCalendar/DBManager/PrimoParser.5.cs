@@ -1,7 +1,5 @@
-using INIFileParser;
 using Newtonsoft.Json;
 using PRIMOSync_WebCalendar.Utils;
-using PRIMOSync_WebCalendar.Model;
 using PRIMOGetWeb;
 using PRIMOSync_WebCalendar.Utils.Lib;
 using System;
@@ -272,7 +270,7 @@ namespace PRIMOSync_WebCalendar.DBManager
             return SHrs;
         }
 
-        public DataTable GetDataForJson(string pNomeOrigine, string pDtaSyncro, string pSearchForCustomer, int pSearchID = 0)
+        public DataTable GetDataForJson(string pNomeOrigine, string pDtaSyncro, string pSearchForCustomer = "", int pSearchID = 0)
         {
             DataTable _dt = null;
 

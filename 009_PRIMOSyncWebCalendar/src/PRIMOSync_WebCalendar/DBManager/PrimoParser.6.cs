@@ -2,7 +2,6 @@ using Newtonsoft.Json;
 using PRIMOGetWeb;
 using PRIMOGetWeb.DBManager;
 using PRIMOSync_WebCalendar.Utils.Lib;
-using PRIMOSync_WebCalendar.WebCalendarService;
 using System;
 using System.Collections.Generic;
 using System.Data;

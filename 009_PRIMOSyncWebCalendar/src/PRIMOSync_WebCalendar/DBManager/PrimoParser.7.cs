@@ -11,7 +11,7 @@ using PRIMOGetWeb.DBManager;
 
 namespace PRIMOSync_WebCalendar.DBManager
 {
-    public class PrimoParser
+    public partial class PrimoParser
     {
         public string WorkOperator_ToJSON(List<OperatorWorktime> pWorktime)
         {

@@ -1,3 +1,4 @@
+using System.Data.OleDb;
 namespace PRIMOSync_WebCalendar.DBManager
 {
     using System;
@@ -13,10 +14,8 @@ namespace PRIMOSync_WebCalendar.DBManager
     using IniParser.Model;
     using PRIMOGetWeb.DBManager;
     using PRIMOGetWeb.SettingsIni;
-    using PRIMOGetWeb.SettingsIni.IniSettingsUtils;
-    using PRIMOSync_WebCalendar.DataManager;
+    using static PRIMOGetWeb.SettingsIni.IniSettingsUtils;
     using PRIMOSync_WebCalendar.Utils.Lib;
-    using System.Data.OleDb;
 
     public partial class PrimoParser
     {

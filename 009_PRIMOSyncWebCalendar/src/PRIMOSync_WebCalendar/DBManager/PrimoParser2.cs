@@ -11,7 +11,7 @@ using System.IO;
 using System.Globalization;
 
 using PRIMOSync_WebCalendar.Utils.Lib;
-using TableStructure;
+using static PRIMOSync_WebCalendar.DBManager.TableStructure;
 
 
 namespace PRIMOSync_WebCalendar.DBManager

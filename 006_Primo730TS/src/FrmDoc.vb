@@ -204,6 +204,8 @@ Public Class FrmDoc
             ' fire the counting logic.
             AddHandler DGVDocument.CellValueChanged, AddressOf DGVDocument_CellValueChanged
             AddHandler DGVDocument.CurrentCellDirtyStateChanged, AddressOf DGVDocument_CurrentCellDirtyStateChanged
+            ' Mono's grid never raises CurrentCellDirtyStateChanged: a click on a box reaches the same handler.
+            AddHandler DGVDocument.CellContentClick, AddressOf DGVDocument_CurrentCellDirtyStateChanged
 
             Call ToolTipAlert.SetToolTip(LblAlert, "ATTENZIONE! Codici Fiscali mancanti!")
             Call ToolTipAlert.SetToolTip(LblAlertAzienda, "ATTENZIONE! Codice Fiscale Azienda mancante!")
@@ -383,7 +385,7 @@ Public Class FrmDoc
         ' Only rows whose holder has a tax code (ANCODFIS) update the counters. Bulk changes from
         ' the header checkbox are skipped here, because HeaderCheckBoxClick sets the counter
         ' itself.
-        If gridView.CurrentRow.Cells("ANCODFIS").Value.ToString.Trim.Length > 0 Then
+        If gridView.Rows(e.RowIndex).Cells("ANCODFIS").Value.ToString.Trim.Length > 0 Then
             If (isHeaderCheckBoxClicked) Then
                 Return
             End If

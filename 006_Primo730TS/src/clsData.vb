@@ -32,7 +32,7 @@ Public Class clsData
         Dim mDatareader As OleDbDataReader
         Dim result As New List(Of String)
         Try
-            mOleDbCmd = New OleDb.OleDbCommand
+            mOleDbCmd = New OleDbCommand
             If mConnLocal.State = ConnectionState.Closed Then mConnLocal.Open()
             mSQLQuery = "Select AZMAILUPUSR, AZMAILUPPSW, AZMAILUPURL, AZMAILMITTEN, AZMAILINDMITT, AZMAILSMTP FROM ANA_AZIENDE " & _
                               "Where AZCODAZI=?"
@@ -64,7 +64,7 @@ Public Class clsData
         Dim mDatareader As OleDbDataReader
         Dim result As New List(Of String)
         Try
-            mOleDbCmd = New OleDb.OleDbCommand
+            mOleDbCmd = New OleDbCommand
             If mConnLocal.State = ConnectionState.Closed Then mConnLocal.Open()
             mSQLQuery = "Select AZPIVAZI, AZCODFISAZI FROM ANA_AZIENDE " & _
                               "Where AZCODAZI=?"
@@ -183,6 +183,9 @@ Public Class clsData
         End If
         mOleDbDataAdapt = New OleDbDataAdapter(SqlEsecute, mConnLocal)
         mOleDbDataAdapt.Fill(DsRecDocs)
+        ' TSRIMB comes as text (''): the grid's check box column bound to it needs Boolean values.
+        DsRecDocs.Columns.Remove("TSRIMB")
+        DsRecDocs.Columns.Add("TSRIMB", GetType(Boolean)).SetOrdinal(0)
         mOleDbDataAdapt.Dispose()
         mConnLocal.Close()
         Return DsRecDocs
@@ -486,7 +489,6 @@ Public Class clsData
                 .FalseValue = False
                 .TrueValue = True
                 .IndeterminateValue = False
-                .Selected = False
                 .Frozen = True
             End With
 
@@ -518,7 +520,6 @@ Public Class clsData
         With checkboxcolumn
             .DataPropertyName = m_HeaderText
             .HeaderText = "Sel."
-            .Selected = False
             .Name = m_HeaderText
             .FlatStyle = FlatStyle.Standard
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
@@ -580,7 +581,7 @@ Public Class clsData
                     If (cell.ColumnIndex >= 16 And cell.ColumnIndex < 31) Then
                         iFlag = True
                         If (Not cell.Value Is DBNull.Value) Then
-                            Select Case cell.ValueType
+                            Select Case cell.Value.GetType
                                 Case Type.GetType("System.DateTime")
                                     drXML(iCol) = Convert.ToDateTime(cell.Value)
                                 Case Type.GetType("System.Double")

@@ -81,6 +81,7 @@ static class JetSql
                 else if (u == "DISTINCTROW") t[i] = new Tok('i', "DISTINCT");
                 else if (u == "MOD") t[i] = new Tok('o', "%");
                 else if (u == "DELETE" && IsOp(t, Next(t, i), "*")) t[Next(t, i)] = new Tok(' ', "");
+                else if (u == "ON" && Is(t, Prev(t, Prev(t, i)), "INDEX") && Is(t, Prev(t, Prev(t, Prev(t, i))), "DROP")) { t[Next(t, i)] = new Tok(' ', ""); t[i] = new Tok(' ', ""); } // DROP INDEX x ON t
                 else if (Functions.TryGetValue(u, out var f) && IsOp(t, Next(t, i), "(") && !IsOp(t, Prev(t, i), ".")) t[i] = new Tok('i', f);
             }
             else if (k.K == 'o' && k.S == "+" && (t[Math.Max(Prev(t, i), 0)].K == 's' || (Next(t, i) < t.Count && t[Next(t, i)].K == 's'))) t[i] = new Tok('o', "||");
@@ -295,7 +296,7 @@ static class JetSql
         if (registered) return;
         registered = true;
         foreach (var type in typeof(JetSql).Assembly.GetTypes())
-            if (type.IsSubclassOf(typeof(SqliteFunction))) SqliteFunction.RegisterFunction(type);
+            if (!type.IsAbstract && type.IsSubclassOf(typeof(SqliteFunction))) SqliteFunction.RegisterFunction(type);
     }
 
     // Jet's schema rowsets that the parts read, from sqlite_master and PRAGMA

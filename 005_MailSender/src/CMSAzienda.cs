@@ -190,8 +190,8 @@ namespace MailSender
         }
 
         /// <summary>
-        /// True only when a port and an SMTP host are set and, if BServerAut is on, CsUser and
-        /// CsPwd are also non-empty.
+        /// True only when a port and an SMTP host are set and, if BServerAut is on, CsEmailUser
+        /// and CsEmailPwd are also non-empty.
         /// </summary>
         public bool CanSendEmail()
         {
@@ -203,8 +203,8 @@ namespace MailSender
                     String.IsNullOrEmpty(m_csSmtp)) return false; 
 
                 if(BServerAut)
-                    if(String.IsNullOrEmpty(m_csUser) || 
-                        String.IsNullOrEmpty(m_csPwd)) return false; 
+                    if(String.IsNullOrEmpty(m_csEmailUser) || 
+                        String.IsNullOrEmpty(m_csEmailPwd)) return false; 
 
                 return true; 
             }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Data.OleDb;
 using System.Linq;
 using MailSender.Utility;
 using System.Windows;
@@ -15,7 +16,7 @@ namespace MailSender
     {
         #region Private Var
 
-        System.Data.OleDb.OleDbConnection m_cConn = null;
+        OleDbConnection m_cConn = null;
 
         System.Data.SqlClient.SqlConnection m_cConnSQL = null;
         #endregion
@@ -39,7 +40,7 @@ namespace MailSender
 
         #region Public Prop
 
-        public System.Data.OleDb.OleDbConnection CConn
+        public OleDbConnection CConn
         {
             get { return m_cConn; }
             set { m_cConn = value; }
@@ -67,7 +68,7 @@ namespace MailSender
                 if (App.CDocument.CsDBType == "0")
                 {
                     /// crea la connessione in base alla stringa di accesso
-                    this.CConn = new System.Data.OleDb.OleDbConnection(App.CDocument.CsConnString);
+                    this.CConn = new OleDbConnection(App.CDocument.CsConnString);
                     /// apre la connessione
                     this.CConn.Open();
                 }
@@ -159,10 +160,10 @@ namespace MailSender
             // values, not table names.
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI";// select * from filtro
 
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             try
             {
-                System.Data.OleDb.OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
+                OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
                 // An empty table returns false, the same result as a failure. The close below is
                 // skipped, so the connection stays open.
                 if (!cSqlReader.HasRows)
@@ -288,10 +289,10 @@ namespace MailSender
             string csCondizione = "( FLDDAT_DA >= \"" + System.DateTime.Now.ToShortDateString() + "\" ) AND ( FLDAT_AL <= " + System.DateTime.Now.ToShortDateString() + " )";
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE " + csCondizione;
 
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             try
             {
-                System.Data.OleDb.OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
+                OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
                 // No matching filters yields false with an empty list, and the connection stays
                 // open.
                 if (!cSqlReader.HasRows)
@@ -350,10 +351,10 @@ namespace MailSender
             string csCondizione = "( FLDDAT_DA < \"" + System.DateTime.Now.ToShortDateString() + "\" ) OR ( FLDAT_AL > " + System.DateTime.Now.ToShortDateString() + " )";
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE " + csCondizione;
 
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             try
             {
-                System.Data.OleDb.OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
+                OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
                 if (!cSqlReader.HasRows)
                     return false;
 
@@ -414,13 +415,13 @@ namespace MailSender
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // The id is bound as a parameter rather than concatenated into the text.
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLDCODICE = ?";
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // OleDb binds "?" placeholders by position and ignores their names. The order of
             // AddWithValue calls must match the order of "?" in the text.
             cSqlCommand.Parameters.AddWithValue("?", csId);
             try
             {
-                System.Data.OleDb.OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
+                OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
                 if (!cSqlReader.HasRows)
                     return false;
 
@@ -477,7 +478,7 @@ namespace MailSender
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // Parameters follow the SET list in order and end with the id for the WHERE clause.
             string csQuery = @"Update " + cAzi.CsId + "FILSPE_CLI SET FLDDESCRI = ?, FLFRASQL = ?, FLDDAT_DA = ?, FLDAT_AL = ? WHERE FLDCODICE = ?";
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // Null arguments are stored as empty strings.
             cSqlCommand.Parameters.AddWithValue("?", csNome ?? string.Empty);
             cSqlCommand.Parameters.AddWithValue("?", csFilterContent ?? string.Empty);
@@ -527,7 +528,7 @@ namespace MailSender
 
             // Four placeholders, bound below in the same order as the column list.
             string csQuery = @"Insert into FILTER ( FILTER_NAME, FILTER_QUERY,FLDDAT_DA,FLDAT_AL ) Values ( ?,?,?,? )";
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             cSqlCommand.Parameters.AddWithValue("?", csName ?? string.Empty);
             cSqlCommand.Parameters.AddWithValue("?", csFilterContent ?? string.Empty);
             cSqlCommand.Parameters.AddWithValue("?", csDataDa ?? string.Empty);
@@ -568,7 +569,7 @@ namespace MailSender
                 return bRet;
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             string csQuery = @"DELETE FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLDCODICE = ?";
-            System.Data.OleDb.OleDbCommand cSqlCommand = new System.Data.OleDb.OleDbCommand(csQuery, this.CConn);
+            OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // A null id is sent as an empty string, so it can match only rows with an empty code.
             cSqlCommand.Parameters.AddWithValue("?", csId ?? string.Empty);
             try

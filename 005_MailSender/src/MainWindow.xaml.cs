@@ -10,7 +10,6 @@ using MailSender.Dlg;
 using Sid.Windows.Controls;
 using Microsoft.Win32;
 using Xceed.Wpf.Toolkit;
-using MailSender.Thread;
 using MailSender.CustomControl;
 using ColorConverter = System.Windows.Media.ColorConverter;
 
@@ -448,9 +447,9 @@ namespace MailSender
                     }
 
                     if (App.CDocument.CsDBType == "0")
-                        bOkInserimento = cPrimoDbWorker.InsertEmail(cEmailList, ref iNumInserimenti, ref iNumErrori);
+                        bOkInserimento = cPrimoDbWorker.InsertEmail(cEmailList, ref iNumErrori, ref iNumInserimenti) && iNumErrori == 0;
                     else
-                        bOkInserimento = cPrimoDbWorker.InsertEmail_SQL(cEmailList, ref iNumInserimenti, ref iNumErrori);
+                        bOkInserimento = cPrimoDbWorker.InsertEmail_SQL(cEmailList, ref iNumErrori, ref iNumInserimenti) && iNumErrori == 0;
                 }
                 else if (m_cTabControl.SelectedIndex == 1)
                 {
@@ -515,9 +514,9 @@ namespace MailSender
                     }
 
                     if (App.CDocument.CsDBType == "0")
-                        bOkInserimento = cPrimoDbWorker.InsertEmail(cEmailList, ref iNumInserimenti, ref iNumErrori);
+                        bOkInserimento = cPrimoDbWorker.InsertEmail(cEmailList, ref iNumErrori, ref iNumInserimenti) && iNumErrori == 0;
                     else
-                        bOkInserimento = cPrimoDbWorker.InsertEmail_SQL(cEmailList, ref iNumInserimenti, ref iNumErrori);
+                        bOkInserimento = cPrimoDbWorker.InsertEmail_SQL(cEmailList, ref iNumErrori, ref iNumInserimenti) && iNumErrori == 0;
                 }
 
 

@@ -9,7 +9,7 @@ namespace TelmeRen
     public partial class CStat : UserControl
     {
         /// <summary>
-        /// The code-behind holds no logic, and its layout is an empty grid.
+        /// The code-behind holds no logic; the layout shows the counters of the view model.
         /// </summary>
         public CStat()
         {

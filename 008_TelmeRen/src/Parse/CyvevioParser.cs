@@ -8,6 +8,7 @@ using System.IO;
 using TelmeRen.Settings;
 using TelmeRen.Resources.UI.Controls.Models;
 using System.Data.SQLite;
+using Log = TelmeRen.Utils.Lib.Log;
 
 
 namespace TelmeRen.Parse
@@ -92,7 +93,7 @@ namespace TelmeRen.Parse
                 }
                 else
                 {
-                    accessoDatabase.ConnectRemoteNSServer("203.0.113.10\\SQL2008NS,1433", "000000SystemNS", "saNS", "<NS_PASSWORD>");
+                    accessoDatabase.ConnectRemoteNSServer(System.Configuration.ConfigurationManager.AppSettings["NSServer"], "000000SystemNS", "saNS", "<NS_PASSWORD>");
 
                     // The licence check runs against the remote server connection opened on the
                     // line above, so that connection must exist before this call.
@@ -165,12 +166,10 @@ namespace TelmeRen.Parse
 
                         bool _enableWriteLog = Settings.Configuration.EnableWriteLog_Setting();
 
-                        // The local read and Close always run, even for SQL Server; on that path
-                        // the table is then replaced by the SQL Server read.
-                        dtEvents = accessoDatabase.ReadAllEvents(accessoDatabase.m_ConnectionLocal, lastAzienda, LastCalendarSyncro, UseCloseEvents);
-                        accessoDatabase.m_ConnectionLocal.Close();
                         if (_tipo == "0")
                         {
+                            dtEvents = accessoDatabase.ReadAllEvents(accessoDatabase.m_ConnectionLocal, lastAzienda, LastCalendarSyncro, UseCloseEvents);
+                            accessoDatabase.m_ConnectionLocal.Close();
                         }
                         else
                         {

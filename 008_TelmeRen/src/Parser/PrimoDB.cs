@@ -11,7 +11,7 @@ namespace TelmeRen.Parser
     /// <summary>
     /// Parsing db di primo
     /// </summary>
-   class PrimoDB:PrimoParser
+   class CyvevioDB:CyvevioParser
     {
 
         /// <summary>

@@ -15,6 +15,7 @@ using System.IO;
 using System.Windows.Media;
 using System.Text;
 using System.Xml.Linq;
+using Log = TelmeRen.Utils.Lib.Log;
 
 namespace TelmeRen.Settings
 {
@@ -200,7 +201,7 @@ namespace TelmeRen.Settings
 
 
         /// <summary>
-        /// This returns true whenever the file can be read, not the value stored in DeleteCloseEv.
+        /// Returns the value stored in DeleteCloseEv; false when the file cannot be read.
         /// </summary>
         public static bool Read_CloseEvent_Settings()
         {
@@ -217,7 +218,7 @@ namespace TelmeRen.Settings
                     DeleteCloseEv = (bool)config.Element("DeleteCloseEv")
                 };
 
-                return true;
+                return _currentSettings.DeleteCloseEv;
             }
             catch (Exception ex)
             {

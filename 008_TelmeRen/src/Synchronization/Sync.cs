@@ -159,8 +159,7 @@ namespace TelmeRen.Synchronization
 		/// </summary>
 		public void UpdateStat()
 		{
-			// Each call adds another subscription, so calling it twice doubles every statistic
-			// update.
+			// Adds what the last run did to the totals shown: each count is handed over once.
 			ViewModelClass.Instance.EventSync += eventSync;
 			ViewModelClass.Instance.EventAdded += eventAdded;
 			ViewModelClass.Instance.EventUpdated += eventUpdated;

@@ -166,8 +166,7 @@ namespace ExportGoogleEventClass.ExportGCalendar
         /// </summary>
         public void ConnectLiteDB(string  p_nomeFileLiteDB, string p_Pathsyncro)
         {
-            // The path is plain concatenation, so p_Pathsyncro must end with a separator.
-            String db_path = p_Pathsyncro + p_nomeFileLiteDB;
+            String db_path = Path.Combine(p_Pathsyncro, p_nomeFileLiteDB);
 
             if (!File.Exists(db_path))
             {

@@ -6,7 +6,7 @@ using System.Net.Sockets;
 namespace ExportGoogleEventClass.ExportGCalendar
 {
     /// <summary>
-    /// Queries pool.ntp.org over SNTP.
+    /// Queries the SNTP server named by the NtpServer application setting.
     /// </summary>
     public class WWWClass
     {
@@ -16,7 +16,7 @@ namespace ExportGoogleEventClass.ExportGCalendar
             try
             {
                 const int SNTP_PORT = 123;
-                const string sntServer = "pool.ntp.org";
+                string sntServer = System.Configuration.ConfigurationManager.AppSettings["NtpServer"];
 
                 //Data di Input/ Output che contiene le info date e ora
                 // per semplicità la sua lunghezza è 48 anche se ce ne servono solo 47

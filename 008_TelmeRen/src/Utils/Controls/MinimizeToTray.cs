@@ -1,4 +1,3 @@
-using Microsoft.Practices.Prism.Mvvm;
 using TelmeRen.Properties;
 using TelmeRen.Resources.UI.Controls.VM;
 using System;

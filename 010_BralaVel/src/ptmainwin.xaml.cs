@@ -11,7 +11,6 @@ using SMStrend;
 using BralaVel.Status;
 using System.Data.OleDb;
 using BralaVel.Dlg;
-using BralaVel.Dao;
 using BralaVel.DbMngr;
 using System.Windows.Input;
 using BralaVel.DbWrapper;
@@ -865,7 +864,7 @@ namespace BralaVel
                     if (csIdAziendaCorrente != cInvio.CsIdAzienda)
                     {
                         CPTAzienda cAzienda = null;
-                        ePrimoStatus = CPTAziendaMngr.GetAziendaByIdPrimo(cInvio.CsIdAzienda, ref cAzienda);
+                        ePrimoStatus = CPTAziendaMngr.GetAziendaByIdPrimo(cInvio.CsIdAzienda, out cAzienda);
                         App.g_cDoc.CAziendaCorrente = cAzienda;
                         cSmsMngr = new CPTSmsServiceMngr(cAzienda.CsUser, cAzienda.CsPwd, SMSType.GOLD_PLUS);
                         if (!cSmsMngr.Login(ref cConnection))
@@ -892,7 +891,7 @@ namespace BralaVel
                     }
 
                     TimeSpan cRitardo = DateTime.Now.Subtract(cInvio.CData);
-                    if (cRitardo.Hours > CN_DELAY_HOURS)
+                    if (cRitardo.TotalHours > CN_DELAY_HOURS)
                         continue;
 
                     List<string> cListCellFalliti = null;

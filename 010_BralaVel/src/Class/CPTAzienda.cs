@@ -245,7 +245,7 @@ namespace BralaVel.Class
             if (BServerAut)
             {
                 // IF server richiede autentica AND (user <> vuoto AND pwd<> vuoto)
-                if (String.IsNullOrEmpty(CsUser) || String.IsNullOrEmpty(CsPwd))
+                if (String.IsNullOrEmpty(CsEmailUser) || String.IsNullOrEmpty(CsEmailPwd))
                     return false;
             }
 

@@ -665,7 +665,7 @@ namespace BralaVel.Class
                 // Queries the database on each read. An unknown CsIdAzienda yields an empty name
                 // rather than null.
                 CPTAzienda cAzienda = null;
-                CPTAziendaMngr.GetAziendaByIdPrimo(CsIdAzienda, ref cAzienda);
+                CPTAziendaMngr.GetAziendaByIdPrimo(CsIdAzienda, out cAzienda);
                 string csAziendaRagSoc = string.Empty;
                 if (cAzienda != null)
                     csAziendaRagSoc = cAzienda.CsNome;
@@ -712,7 +712,7 @@ namespace BralaVel.Class
             CPTInvii cCloneInvio = new CPTInvii();
 
             // svuoto gli id
-            this.NID            = 0;
+            cCloneInvio.NID     = 0;
 
             // Inizializzo eventuali valori
             cCloneInvio.NTentativi  = 0;

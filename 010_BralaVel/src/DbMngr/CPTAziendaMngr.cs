@@ -367,8 +367,9 @@ namespace BralaVel.DbMngr
         /// Same field mapping as GetAziendaById but keyed on csIdPrimo. Exactly one matching row is
         /// required, and exceptions map to EX_EXIST_AZ_BY_IDPRIMO.
         /// </summary>
-        public static eStato GetAziendaByIdPrimo(string csId, ref CPTAzienda cAzienda)
+        public static eStato GetAziendaByIdPrimo(string csId, out CPTAzienda cAzienda)
         {
+            cAzienda = null;
             try
             {
                 //check input

@@ -75,12 +75,12 @@ namespace BralaVel.Dlg
             table.SetWidths(widthsTabella);
             Font fontCellaIntestazione = new Font();
             fontCellaIntestazione.Size = 14f;
-            fontCellaIntestazione.Color = BaseColor.BLACK;
+            fontCellaIntestazione.Color = BaseColor.Black;
             PdfPCell cellaIntestazione = new PdfPCell(new Phrase("Riepilogo Sms.\n Data: " + m_cInvio.CData.ToShortDateString() + "\n Ora: " + m_cInvio.CsOraInvio
                 + "\nAzienda: " + App.g_cDoc.CAziendaCorrente.CsNome, fontCellaIntestazione));
             cellaIntestazione.Colspan = 3;
             cellaIntestazione.HorizontalAlignment = Element.ALIGN_CENTER;
-            cellaIntestazione.BackgroundColor = BaseColor.LIGHT_GRAY;
+            cellaIntestazione.BackgroundColor = BaseColor.LightGray;
             PdfPCell cellaTestoSms = new PdfPCell(new Phrase("Testo Sms:\n " + m_cInvio.CsTesto));
             cellaTestoSms.Colspan = 3;
             // 1 is Element.ALIGN_CENTER.
@@ -94,13 +94,13 @@ namespace BralaVel.Dlg
             var lstDestinatari = m_cListViewCellulari.ItemsSource as List<CPTDestinatari>;
             Font fontCellaDest = new Font();
             fontCellaDest.Size = 14f;
-            fontCellaDest.Color = BaseColor.BLACK;
+            fontCellaDest.Color = BaseColor.Black;
             PdfPCell cellaCodice = new PdfPCell(new Phrase("Codice",fontCellaDest));
-            cellaCodice.BackgroundColor = BaseColor.LIGHT_GRAY;
+            cellaCodice.BackgroundColor = BaseColor.LightGray;
             PdfPCell cellaNome = new PdfPCell(new Phrase("Nome",fontCellaDest));
-            cellaNome.BackgroundColor = BaseColor.LIGHT_GRAY;
+            cellaNome.BackgroundColor = BaseColor.LightGray;
             PdfPCell cellaNumero = new PdfPCell(new Phrase("Numero",fontCellaDest));
-            cellaNumero.BackgroundColor = BaseColor.LIGHT_GRAY;
+            cellaNumero.BackgroundColor = BaseColor.LightGray;
             // Cells fill the three columns left to right, so each recipient takes one row in
             // Codice, Nome, Cell order.
             table.AddCell(cellaCodice);

@@ -39,7 +39,7 @@ namespace BralaVel.Support
             }
         }
 
-        public static int ValidateInt(object cVal)
+        public static int ValidateInt(this object cVal)
         {
             if (cVal == null)
                 return 0;
@@ -54,7 +54,7 @@ namespace BralaVel.Support
             }
         }
 
-        public static string ValidateString(object cVal)
+        public static string ValidateString(this object cVal)
         {
             if (cVal == null)
                 return String.Empty;

@@ -2,8 +2,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media.Animation;
-using BralaVel.Forms;
-using BralaVel.Services;
 using System.Windows.Threading;
 
 namespace BralaVel.UserCtrl

@@ -896,13 +896,13 @@ namespace BralaVel.UserCtrl
 
            iTextSharp.text.Font font8 = new iTextSharp.text.Font();
            font8.Size = 14;
-           font8.Color = BaseColor.BLACK;
+           font8.Color = BaseColor.Black;
 
            PdfPCell cellRiepilogo = new PdfPCell(new Phrase("Riepilogo Sms Inviati. Periodo: Da " + cDataInvioDa.ToShortDateString() + " a " + cDataInvioA.ToShortDateString() + " - Azienda: " + App.g_cDoc.CAziendaCorrente.CsNome, font8));
            cellRiepilogo.Colspan = 7;
            // 1 centers the title, which spans all seven columns.
            cellRiepilogo.HorizontalAlignment = 1;
-           cellRiepilogo.BackgroundColor = iTextSharp.text.BaseColor.LIGHT_GRAY;   
+           cellRiepilogo.BackgroundColor = iTextSharp.text.BaseColor.LightGray;   
 
            bodyTable.AddCell(cellRiepilogo);
 
@@ -912,29 +912,29 @@ namespace BralaVel.UserCtrl
            List<CPTInvii> listInvii = m_cSmsGrid.ItemsSource as List<CPTInvii>;
             font8 = new iTextSharp.text.Font();
             font8.Size = 14;
-            font8.Color = BaseColor.BLACK;
+            font8.Color = BaseColor.Black;
 
             PdfPCell cellTipo = new PdfPCell(new Phrase("Tipo", font8));
-            cellTipo.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellTipo.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
            
             PdfPCell cellDestinatario = new PdfPCell(new Phrase("Destinatario", font8));
-            cellDestinatario.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellDestinatario.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
              PdfPCell cellNumero = new PdfPCell(new Phrase("Numero", font8));
-            cellNumero.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellNumero.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
             PdfPCell cellCellulare = new PdfPCell(new Phrase("Cellulare", font8));
-            cellCellulare.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellCellulare.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
             PdfPCell cellTentativi = new PdfPCell(new Phrase("Tentativi", font8));
-            cellTentativi.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellTentativi.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
              PdfPCell cellTesto = new PdfPCell(new Phrase("Testo", font8));
-            cellTesto.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellTesto.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
              PdfPCell cellData = new PdfPCell(new Phrase("Data", font8));
-            cellData.BackgroundColor =iTextSharp.text.BaseColor.LIGHT_GRAY;
+            cellData.BackgroundColor =iTextSharp.text.BaseColor.LightGray;
 
           
 

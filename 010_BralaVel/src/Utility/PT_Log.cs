@@ -17,7 +17,7 @@ namespace BralaVel.Utility
     /// Holds one logger for the whole process. Every write method needs InitLogManager to have run
     /// first.
     /// </summary>
-    public class PTLogSupp
+    public static class PTLogSupp
     {
         #region Variabili private
 
@@ -85,7 +85,7 @@ namespace BralaVel.Utility
         /// Applica sul Log il testo di ritorno dell'eccezione specificata in ingresso
         /// </summary>
         /// <param name="ex">Eccezione occorsa</param>
-        public static void WriteLogException(Exception ex)
+        public static void WriteLogException(this Exception ex)
         {
             try
             {

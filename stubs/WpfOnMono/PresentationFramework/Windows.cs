@@ -11,7 +11,20 @@ namespace System.Windows
             Console.Error.WriteLine("[MessageBox] " + messageBoxText);
             return MessageBoxResult.OK;
         }
+
+        // 010_BralaVel
+        public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon)
+        {
+            return Show(caption + ": " + messageBoxText);
+        }
     }
+
+    public enum MessageBoxButton { OK = 0, OKCancel = 1, YesNoCancel = 3, YesNo = 4 }
+
+    public enum MessageBoxImage { None = 0, Error = 16, Question = 32, Warning = 48, Information = 64 }
+
+    /// <summary>Base of the parts' windows (010_BralaVel), so that classes holding one load; no window is shown.</summary>
+    public class Window { }
 
     public class Application
     {

@@ -169,6 +169,9 @@ Partial Public Class FrmMailMarketing
             AddHandler DGVCustomer.CurrentCellDirtyStateChanged, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
             AddHandler DGVFiltriSpeciali.CellValueChanged, AddressOf DGVCustomer_CellValueChanged
             AddHandler DGVFiltriSpeciali.CurrentCellDirtyStateChanged, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
+            ' Mono's grid never raises CurrentCellDirtyStateChanged: a click on a box reaches the same handler.
+            AddHandler DGVCustomer.CellContentClick, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
+            AddHandler DGVFiltriSpeciali.CellContentClick, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
 
             ToolTipAlert.SetToolTip(LblAlert, "ATTENZIONE! eMail con errori!")
             ToolTipAlert.SetToolTip(LblAlertFiltri, "ATTENZIONE! eMail con errori!")
@@ -443,6 +446,7 @@ Partial Public Class FrmMailMarketing
         Dim htmlCodeNew As String = ""
         htmlCodeNew = ReplaceStringHtml(old_PreviewHtmlCode, DGVCustomFields.DataSource)
         WBPreview.DocumentText = htmlCodeNew
+        RTBPreview.Text = htmlCodeNew
     End Sub
 
 
@@ -480,6 +484,7 @@ Partial Public Class FrmMailMarketing
         If isSelectCustomer(DGVFiltriSpeciali, DGVCustomer, DGVSelectedMail) = False Then
             KOmsg = "Nessun nominativo e mail valida selezionati."
             AddOK_KOPicture(GroupBoxResultInvio, "ko", PictureOK, LinkDetail, 1, LblPassaggio1, KOmsg)
+            startSendMailProcess = False : EnableDisableButton(startSendMailProcess, ListBottoni) : Me.Cursor = Cursors.Arrow
             Exit Sub
         Else
             AddOK_KOPicture(GroupBoxResultInvio, "ok", PictureOK, LinkDetail, 1, LblPassaggio1, KOmsg)
@@ -489,7 +494,9 @@ Partial Public Class FrmMailMarketing
             ' The sent HTML is whatever the preview currently shows, including any field
             ' substitutions. The "&sect;|" and "|&sect;" delimiters are removed, keeping the text
             ' between them.
-            Dim HtmlMytext As String = WBPreview.DocumentText
+            ' Mono has no browser engine here, so DocumentText reads back "": RTBPreview then holds the
+            ' same HTML, set with the preview.
+            Dim HtmlMytext As String = If(WBPreview.DocumentText.Length > 0, WBPreview.DocumentText, RTBPreview.Text)
             HtmlMytext = HtmlMytext.Replace("&sect;|", "")
             HtmlMytext = HtmlMytext.Replace("|&sect;", "")
             Dim TabName As String = TabControl1.SelectedTab.Text
@@ -527,7 +534,7 @@ Partial Public Class FrmMailMarketing
                             AddOK_KOPicture(GroupBoxResultInvio, "ko", PictureOK, LinkDetail, idx + 3, LblPassaggio4, KOmsg)
                         End If
 
-                    Case 2
+                    Case 3
                         ' accessMailUp(2) must contain "/console". The link base is the text
                         ' before it. For example, "host/console/x" with id 42 gives
                         ' "host/frontend/nl_preview_window.aspx?idNL=42".

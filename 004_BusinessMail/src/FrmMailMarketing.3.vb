@@ -60,7 +60,7 @@ Partial Public Class FrmMailMarketing
         Return AppoHtml
     End Function
 
-    Private Function LoadSpecialFilter(ByVal mComboFilter As ComboBox, ByVal mConn As OleDb.OleDbConnection, mAzienda As String) As String
+    Private Function LoadSpecialFilter(ByVal mComboFilter As ComboBox, ByVal mConn As OleDbConnection, mAzienda As String) As String
         Dim dt As DataTable = clsData.SpecialFilterFields(mConn, mAzienda)
 
         mComboFilter.DataSource = dt

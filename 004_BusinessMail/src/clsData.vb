@@ -33,7 +33,7 @@ Public Class clsData
         m_nomeFileDbLocal = nomeFileDb
         ' The connection is only created here, not opened. The file path goes into the connection
         ' string as given.
-        m_ConnectionLocal = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & m_nomeFileDbLocal & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD;")
+        m_ConnectionLocal = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & m_nomeFileDbLocal & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD;")
 
     End Sub
 
@@ -53,7 +53,7 @@ Public Class clsData
     '/////////////////////////////////////////////////////////////////////////
     '   RESTITUISCE UTENZA MAIL UP DA ACCESSO
     '/////////////////////////////////////////////////////////////////////////
-    Public Shared Function UserMailUp(ByVal mConnLocal As OleDb.OleDbConnection, ByVal mCodAzienda As String) As List(Of String)
+    Public Shared Function UserMailUp(ByVal mConnLocal As OleDbConnection, ByVal mCodAzienda As String) As List(Of String)
 
         Dim m_SelStr As String = ""
 
@@ -172,7 +172,7 @@ Public Class clsData
     '/////////////////////////////////////////////////////////////////////////
     '   RESTITUISCE ELENCO CLIENTI CON EMAIL
     '/////////////////////////////////////////////////////////////////////////
-    Public Function CustomerMail(ByVal mConnLocal As OleDb.OleDbConnection, ByVal mCodAzienda As String) As DataTable
+    Public Function CustomerMail(ByVal mConnLocal As OleDbConnection, ByVal mCodAzienda As String) As DataTable
 
         Dim mDtMailCustomers As New DataTable("CustomerMail")
 
@@ -193,7 +193,7 @@ Public Class clsData
             mConnLocal.Open()
         End If
 
-        Dim dataAdapter As New OleDb.OleDbDataAdapter(m_SelStr, mConnLocal)
+        Dim dataAdapter As New OleDbDataAdapter(m_SelStr, mConnLocal)
         dataAdapter.Fill(mDtMailCustomers)
         dataAdapter.Dispose()
 
@@ -237,7 +237,7 @@ Public Class clsData
     '/////////////////////////////////////////////////////////////////////////
     '   RESTITUISCE ELENCO CLIENTI CON EMAIL FILTRATI PER FILTRO SPECIALE
     '/////////////////////////////////////////////////////////////////////////
-    Public Function CustomerFromSpecialFilter(ByVal mConnLocal As OleDb.OleDbConnection, ByVal mTabFilter As String, ByVal mCodFilter As String) As DataTable
+    Public Function CustomerFromSpecialFilter(ByVal mConnLocal As OleDbConnection, ByVal mTabFilter As String, ByVal mCodFilter As String) As DataTable
 
         Dim mDtMailCustomers As New DataTable("SpecialFilterCustomer")
 
@@ -284,7 +284,7 @@ Public Class clsData
 
         If mFrasePerDataView.Length > 0 Then
 
-            Dim dataAdapter As New OleDb.OleDbDataAdapter(mFrasePerDataView, mConnLocal)
+            Dim dataAdapter As New OleDbDataAdapter(mFrasePerDataView, mConnLocal)
 
             'CONTROLLO SE ESISTE ANSELECT
             If (mDtMailCustomers.Columns.Count < 2) Then
@@ -308,7 +308,7 @@ Public Class clsData
                 ' placeholder is used instead.
                 If mFrase.Length > 0 Then
                     dataAdapter.Dispose()
-                    dataAdapter = New OleDb.OleDbDataAdapter(mFrase, mConnLocal)
+                    dataAdapter = New OleDbDataAdapter(mFrase, mConnLocal)
 
                 End If
 
@@ -417,7 +417,7 @@ Public Class clsData
     '/////////////////////////////////////////////////////////////////////////
     '   RESTITUISCE FILTRI SPECIALI PER MAIL
     '/////////////////////////////////////////////////////////////////////////
-    Public Shared Function SpecialFilterFields(ByVal mConnLocal As OleDb.OleDbConnection, ByVal mCodAzienda As String) As DataTable
+    Public Shared Function SpecialFilterFields(ByVal mConnLocal As OleDbConnection, ByVal mCodAzienda As String) As DataTable
 
         Dim mDtSpecialFilter As New DataTable("SpecialFilterMail")
 
@@ -437,7 +437,7 @@ Public Class clsData
             mConnLocal.Open()
         End If
 
-        Dim dataAdapter As New OleDb.OleDbDataAdapter(m_SelStr, mConnLocal)
+        Dim dataAdapter As New OleDbDataAdapter(m_SelStr, mConnLocal)
 
         dataAdapter.Fill(mDtSpecialFilter)
         dataAdapter.Dispose()
@@ -522,6 +522,10 @@ Public Class clsData
 
         End If
 
+        ' The queries give ANSELECT as text ('' as ANSELECT), but the check box column below stores
+        ' True/False in it and GetChecked reads it as Boolean: it becomes a Boolean column at 0.
+        Dim mTabella As DataTable = CType(mGridView.DataSource, DataTable)
+        mTabella.Columns.Remove("ANSELECT") : mTabella.Columns.Add("ANSELECT", GetType(Boolean)).SetOrdinal(0)
 
         mGridView.VirtualMode = True
         mGridView.AutoGenerateColumns = True
@@ -745,7 +749,7 @@ Public Class clsData
                 .FalseValue = False
                 .TrueValue = True
                 .IndeterminateValue = False
-                .Selected = False
+                ' A new column is not selected; mono throws when Selected is set before the column is in a grid.
                 .Frozen = True
 
                 custDataGridView.Columns.Insert(mPosizione, checkBoxColumn)

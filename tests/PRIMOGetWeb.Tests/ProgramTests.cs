@@ -63,7 +63,12 @@ namespace PRIMOGetWeb.Tests
         [Fact]
         public void Watchdog_closes_only_when_no_Primo_process_runs()
         {
-            using (var p = Process.Start(new ProcessStartInfo("mono", "Primo.exe") { WorkingDirectory = Env.Root, UseShellExecute = false }))
+            // mono names a process after its executable file: a copy of the runtime named Primo
+            // runs the host stand-in, so that it shows as process "Primo".
+            var host = Path.Combine(Env.Root, "Primo");
+            if (!File.Exists(host)) File.Copy(Process.GetCurrentProcess().MainModule.FileName, host);
+            Process.Start("chmod", $"+x \"{host}\"").WaitForExit();
+            using (var p = Process.Start(new ProcessStartInfo(host, "Primo.exe") { WorkingDirectory = Env.Root, UseShellExecute = false }))
             {
                 for (int i = 0; i < 50 && Process.GetProcessesByName("Primo").Length == 0; i++) System.Threading.Thread.Sleep(100);
                 Assert.False(Program.ControlMainProcessExecuteProcedure(true));
@@ -71,7 +76,9 @@ namespace PRIMOGetWeb.Tests
                 p.WaitForExit();
             }
             if (Process.GetProcessesByName("Primo").Length == 0)
-                Assert.True(Program.ControlMainProcessExecuteProcedure(true));
+                // Under mono CloseMainWindow on its own process can send SIGTERM: caught here, so the test host lives on.
+                using (new Mono.Unix.UnixSignal(Mono.Unix.Native.Signum.SIGTERM))
+                    Assert.True(Program.ControlMainProcessExecuteProcedure(true));
         }
 
         [Fact]

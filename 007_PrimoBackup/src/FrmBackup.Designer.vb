@@ -539,6 +539,7 @@ Partial Class FrmBackup
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.AutoSize = True
+        Me.WindowState = System.Windows.Forms.FormWindowState.Minimized
         Me.ClientSize = New System.Drawing.Size(734, 478)
         Me.Controls.Add(Me.Button4)
         Me.Controls.Add(Me.LblWaiting)
@@ -562,7 +563,6 @@ Partial Class FrmBackup
         Me.Name = "FrmBackup"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.WindowState = System.Windows.Forms.FormWindowState.Minimized
         CType(Me.PicAlert, System.ComponentModel.ISupportInitialize).EndInit()
         Me.GBBackup.ResumeLayout(False)
         Me.GBBackup.PerformLayout()

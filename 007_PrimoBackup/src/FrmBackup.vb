@@ -349,7 +349,7 @@ Public Class FrmBackup
                     ' Assume the remote database (SqlServer)
                     DBCls.SQLDBNameRemoto = "000000SystemNS"
                     DBCls.SQLPSWDBRemoto = "<REMOTE_SQL_PASSWORD>"
-                    DBCls.SQLServerNameRemoto = "203.0.113.10\SQL2008NS"
+                    DBCls.SQLServerNameRemoto = My.Settings.RemoteSqlServer
                     DBRemCls = New clsDataDB(DBCls.SQLServerNameRemoto, DBCls.SQLDBNameRemoto, DBCls.SQLPSWDBRemoto, 1433)
 
                 End If
@@ -674,7 +674,7 @@ Public Class FrmBackup
                         If Not isNoChange Then
 
                             ' FTP Web Sync Path
-                            If GBSyncroWeb.Visible Then
+                            If Not isSyncroParGen Then
 
                                 If TxtPathSyncro.Text.Trim.Length > 0 Then
 
@@ -1232,6 +1232,8 @@ Public Class FrmBackup
                         booExists = False
                     End Try
                     If booExists Then
+                        requestDeleteFile = CType(WebRequest.Create(New Uri(requestUriDelFile)), FtpWebRequest)
+                        requestDeleteFile.Credentials = New NetworkCredential(mUserFtp, mPswFtp)
                         requestDeleteFile.Method = WebRequestMethods.Ftp.DeleteFile
                         Dim deleteFileResponse As FtpWebResponse = CType(requestDeleteFile.GetResponse(), FtpWebResponse)
                         deleteFileResponse.Close()
@@ -1463,7 +1465,7 @@ Public Class FrmBackup
                 Dim consultCommand As String = "Select ANCODICE, ANDESCRI, ANINDWEB, AN_EMAIL, ANCAUTRA, ANFIDCAR, ANDTRIFC, ANDTSCFC, ANPROFES, ANSOCNET, ANORIGIN, ANPERS01, ANPERS02, ANPERS03, ANPERS04, ANPERS05, ANPERS06, ANPERS07, ANPERS08, ANPERS09 FROM STARTCONTI"
 
                 ' Eseguo la query sul mio db in locale. 
-                Dim consultCustomers As New System.Data.OleDb.OleDbDataAdapter(consultCommand, mconnUnlock)
+                Dim consultCustomers As New OleDbDataAdapter(consultCommand, mconnUnlock)
 
                 Dim OleDbDataSet = New DataSet
 
@@ -1837,7 +1839,7 @@ Public Class FrmBackup
         ' The check ignores case, so "SALES" becomes "SALES.mdb" and "SALES.MDB" stays as it is.
         If Not mNomeDB.ToString.ToLower.Contains(".mdb") Then mNomeDB = mNomeDB & ".mdb"
 
-        Dim DB_NomeFilePhp = "http://backupsync.example/parse.ashx?FN=" & mNomeDB & "&D=1"
+        Dim DB_NomeFilePhp = My.Settings.BackupSyncUrl & "?FN=" & mNomeDB & "&D=1"
 
         Try
 

@@ -205,7 +205,7 @@ Public Class FrmParametri
     Private Function ExecuteWebService(ByVal mNomeDB As String) As String
         ' With the parameterless constructor MainDbName is empty, and the request carries an empty
         ' name.
-        Dim WebServiceAddress As String = "http://primo.example/parse.ashx?FN=" & mNomeDB & "&D=1"
+        Dim WebServiceAddress As String = My.Settings.PrimoWebServiceUrl & "?FN=" & mNomeDB & "&D=1"
         Dim WebServiceExecute As String = ""
 
         Try

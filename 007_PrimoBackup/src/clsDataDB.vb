@@ -232,7 +232,7 @@ Public Class clsDataDB
     Public Function CompattaDatabase(ByVal nomeCompletoFileCopia As String, ByVal pTipoDb As String) As Boolean
 
         Try
-            Dim jetEngine As JRO.JetEngine = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(New Guid("DE88C160-FF2C-11D1-BB6F-00C04FAE22DA"))), JRO.JetEngine)
+            Dim jetEngine As New JRO.JetEngine()
 
             If pTipoDb = 0 Then
 
@@ -260,7 +260,7 @@ Public Class clsDataDB
 
     End Function
 
-    Public Shared Function ManipulateDB(ByRef mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function ManipulateDB(ByRef mConnString As OleDbConnection) As Boolean
         Dim mSql As String = ""
         Try
             Dim oleDbCommand1 As New OleDbCommand
@@ -285,7 +285,7 @@ Public Class clsDataDB
         End Try
     End Function
 
-    Public Shared Function RemoveDBPassword(ByVal mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function RemoveDBPassword(ByVal mConnString As OleDbConnection) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
 
@@ -300,7 +300,7 @@ Public Class clsDataDB
         End Try
     End Function
 
-    Public Shared Function DelTablesDB(ByVal mConnString As System.Data.OleDb.OleDbConnection, ByVal pConnType As Byte, ByVal pServerName As String, ByVal pDBName As String, ByVal pPswSa As String) As Boolean
+    Public Shared Function DelTablesDB(ByVal mConnString As OleDbConnection, ByVal pConnType As Byte, ByVal pServerName As String, ByVal pDBName As String, ByVal pPswSa As String) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
 
@@ -368,7 +368,7 @@ Public Class clsDataDB
 
     End Function
 
-    Public Shared Function DelTablesDB_SYVIVAN(ByVal mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function DelTablesDB_SYVIVAN(ByVal mConnString As OleDbConnection) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
             Dim ListaTabelleVistaSQL As DataTable
@@ -398,7 +398,7 @@ Public Class clsDataDB
             Return False
         End Try
     End Function
-    Public Shared Function DelFieldsDB(ByVal mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function DelFieldsDB(ByVal mConnString As OleDbConnection) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
             Dim oleDbCommand1 As New OleDbCommand
@@ -465,7 +465,7 @@ Public Class clsDataDB
             Return False
         End Try
     End Function
-    Public Shared Function DelFieldsDB_SYVIVAN(ByVal mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function DelFieldsDB_SYVIVAN(ByVal mConnString As OleDbConnection) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
             Dim oleDbCommand1 As New OleDbCommand
@@ -485,7 +485,7 @@ Public Class clsDataDB
     End Function
 
 
-    Public Shared Function DelTablesDB_APP(ByVal mConnString As System.Data.OleDb.OleDbConnection, ByVal pTipoDb As Byte, ByVal pServerName As String, ByVal pDBName As String, ByVal pPswDb As String) As Boolean
+    Public Shared Function DelTablesDB_APP(ByVal mConnString As OleDbConnection, ByVal pTipoDb As Byte, ByVal pServerName As String, ByVal pDBName As String, ByVal pPswDb As String) As Boolean
 
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
@@ -590,7 +590,7 @@ Public Class clsDataDB
         End Try
 
     End Function
-    Public Shared Function DelFieldsDB_APP(ByVal mConnString As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function DelFieldsDB_APP(ByVal mConnString As OleDbConnection) As Boolean
         Try
             If mConnString.State = System.Data.ConnectionState.Closed Then mConnString.Open()
             Dim oleDbCommand1 As New OleDbCommand
@@ -1034,14 +1034,14 @@ Public Class clsDataDB
         End Try
     End Function
 
-    Public Shared Function CreateTableValoriDB_APP(ByVal pConnString As System.Data.OleDb.OleDbConnection, ByVal pCurrencyDays As Integer, ByVal pDataQuery As String, ByVal pTipoDB As Byte) As Boolean
+    Public Shared Function CreateTableValoriDB_APP(ByVal pConnString As OleDbConnection, ByVal pCurrencyDays As Integer, ByVal pDataQuery As String, ByVal pTipoDB As Byte) As Boolean
         Try
             Dim resA As Boolean = False
             Dim sqlcommand0 As String = ""
             If pConnString.State = System.Data.ConnectionState.Closed Then pConnString.Open()
             'prima controllo che non esista già la tabella di lavoro
 
-            Dim schema As DataTable = pConnString.GetOleDbSchemaTable(System.Data.OleDb.OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, "tempRIEPILOGHI"})
+            Dim schema As DataTable = pConnString.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, "tempRIEPILOGHI"})
             Dim oleDbCommand1 As New OleDbCommand
 
             oleDbCommand1.Connection = pConnString

@@ -68,6 +68,14 @@ static class JetSql
 
     public static string Rewrite(string sql)
     {
+        // Jet DDL that SQLite lacks (007): a primary key added or dropped as a named constraint becomes a unique
+        // index of that name; DROP INDEX i ON t drops index i
+        const System.Text.RegularExpressions.RegexOptions ic = System.Text.RegularExpressions.RegexOptions.IgnoreCase;
+        var ddl = System.Text.RegularExpressions.Regex.Match(sql ?? "", @"^\s*ALTER\s+TABLE\s+(\S+)\s+ADD\s+CONSTRAINT\s+(\S+)\s+PRIMARY\s+KEY\s*(?:CLUSTERED\s*)?(\(.*\))\s*$", ic);
+        if (ddl.Success) return "CREATE UNIQUE INDEX " + ddl.Groups[2].Value + " ON " + ddl.Groups[1].Value + " /*PRIMARY KEY*/ " + ddl.Groups[3].Value;
+        ddl = System.Text.RegularExpressions.Regex.Match(sql ?? "", @"^\s*ALTER\s+TABLE\s+\S+\s+DROP\s+CONSTRAINT\s+(\S+)\s*$", ic);
+        if (ddl.Success) return "DROP INDEX IF EXISTS " + ddl.Groups[1].Value;
+        sql = System.Text.RegularExpressions.Regex.Replace(sql ?? "", @"^(\s*DROP\s+INDEX\s+\S+)\s+ON\s+\S+\s*$", "$1", ic);
         var t = Lex(sql ?? "");
         for (int i = 0; i < t.Count; i++)
         {
@@ -346,8 +354,9 @@ static class JetSql
                 foreach (DataRow ix in Query("PRAGMA index_list([" + x.Name + "])").Rows)
                 {
                     if ((string)ix["origin"] == "pk" && pk.Count > 0) continue;
+                    bool primary = (string)ix["origin"] == "pk" || Query("SELECT sql FROM sqlite_master WHERE type = 'index' AND name = '" + ((string)ix["name"]).Replace("'", "''") + "'").Rows.Cast<DataRow>().Any(r => Convert.ToString(r[0]).Contains("/*PRIMARY KEY*/"));
                     foreach (DataRow col in Query("PRAGMA index_info([" + (string)ix["name"] + "])").Rows)
-                        result.Rows.Add(null, null, x.Name, ix["name"], col["name"], null, (string)ix["origin"] == "pk", Convert.ToInt64(ix["unique"]) != 0, Convert.ToInt64(col["seqno"]) + 1);
+                        result.Rows.Add(null, null, x.Name, ix["name"], col["name"], null, primary, Convert.ToInt64(ix["unique"]) != 0, Convert.ToInt64(col["seqno"]) + 1);
                 }
             }
             if (schema == OleDbSchemaGuid.Indexes && R(2) != null)

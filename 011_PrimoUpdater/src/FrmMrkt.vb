@@ -308,7 +308,6 @@ Public Class FrmMrkt
             mPanelButton.Visible = True
             For i As Integer = 0 To ClassCustomer.imagesMkt.Count - 1
 
-                ' More than 11 images would index past the end of the arrays here.
                 PBEnable(i) = New PictureBox
                 PBEnable(i).Image = My.Resources.BluBaloon
                 PBEnable(i).Width = 30

@@ -37,13 +37,6 @@ namespace Google.Apis.Calendar.v3.Data
 
     public class CalendarList : IDirectResponseSchema
     {
-        [JsonProperty("items")] public virtual IList<CalendarListEntry> Items { get; set; }
         [JsonProperty("etag")] public virtual string ETag { get; set; }
-    }
-
-    public class CalendarListEntry
-    {
-        [JsonProperty("id")] public virtual string Id { get; set; }
-        [JsonProperty("summary")] public virtual string Summary { get; set; }
     }
 }

@@ -7,7 +7,7 @@ using HtmlAgilityPack;
 
 namespace Majestic12
 {
-    public enum HTMLchunkType { OpenTag, CloseTag }
+    public enum HTMLchunkType { OpenTag }
 
     public class HTMLchunk
     {

@@ -15,9 +15,9 @@ using System.Text;
 
 namespace SMStrend
 {
-    public enum SMSType { GOLD_PLUS, SILVER, OTHER }
+    public enum SMSType { GOLD_PLUS, OTHER }
 
-    public enum CreditType { GOLD_PLUS, SILVER, FOREIGN, OTHER }
+    public enum CreditType { GOLD_PLUS, FOREIGN, OTHER }
 
     public class Credit
     {

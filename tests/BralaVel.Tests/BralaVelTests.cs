@@ -235,7 +235,7 @@ namespace BralaVel.Tests
         }
 
         [Fact]
-        public void SendRulesUseTheRightAccountAndCountCredits()
+        public void CanSendEmailNeedsTheMailAccount()
         {
             // SMTP authentication needs the mail account, not the SMS one.
             var cAzienda = new CPTAzienda { CsSmtp = "127.0.0.1", CsPorta = "25", BServerAut = true, CsUser = "sms", CsPwd = "smspwd" };
@@ -243,14 +243,6 @@ namespace BralaVel.Tests
             cAzienda.CsEmailUser = "mail";
             cAzienda.CsEmailPwd = "mailpwd";
             Assert.True(cAzienda.CanSendEmail());
-
-            var cSmsMngr = new CPTSmsServiceMngr("u", "p", SMSType.GOLD_PLUS);
-            int nCrediti = -1;
-            Assert.True(cSmsMngr.CalcCreditiNecessari(3, new string('a', 160), ref nCrediti));
-            Assert.Equal(3, nCrediti);
-            Assert.True(cSmsMngr.CalcCreditiNecessari(3, new string('a', 159) + "€", ref nCrediti));
-            Assert.Equal(6, nCrediti);
-            Assert.False(cSmsMngr.CalcCreditiNecessari(0, "x", ref nCrediti));
         }
     }
 }

@@ -22,7 +22,7 @@ namespace BralaVel.Tests
     /// <summary>
     /// A Primo database per test (the CREATE statements of stubs/Primo/primo.sql and the test's rows), opened by
     /// the part through the Jet stand-in as the current document, and an empty ptData.s3db made from the part's
-    /// ptData.sql beside the program. The program's log goes to a temporary folder.
+    /// ptData.sql beside the program. The program's log goes next to the tests.
     /// </summary>
     sealed class Env : IDisposable
     {
@@ -36,7 +36,7 @@ namespace BralaVel.Tests
             var d = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
             while (!File.Exists(Path.Combine(d.FullName, "stubs", "Primo", "primo.sql"))) d = d.Parent;
             Repo = d.FullName;
-            PTLogManager.InitLogManager(Path.Combine(Path.GetTempPath(), "bv_log_" + Guid.NewGuid().ToString("N"), "PTLogs.txt"), "10MB");
+            PTLogManager.InitLogManager(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PTLogs.txt"), "10MB");
         }
 
         public Env(string rows)

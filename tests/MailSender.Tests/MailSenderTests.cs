@@ -144,8 +144,8 @@ namespace MailSender.Tests
 
                 // "Salva modello" keeps name and id; a template without colours gives empty ones.
                 Assert.True(new CMSDbTemplateMngr("0").UpdateTemplateById(cSaved.NId, "Saldi", "<p>Nuovo</p>"));
-                CMSEmailTemplate cRead = null;
-                Assert.True(new CMSDbTemplateMngr("0").GetTemplateById(cSaved.NId, ref cRead));
+                Assert.True(new CMSDbTemplateMngr("0").GetListTemplate(ref cList));
+                CMSEmailTemplate cRead = cList.Single();
                 cWrap = new CMSEmailTemplateWrap(cRead);
                 Assert.Equal(("Saldi", "<p>Nuovo</p>", ""), (cRead.CsName, cWrap.CsContent, cWrap.CsBackGroundColor));
                 Assert.False(new CMSDbTemplateMngr("0").UpdateTemplateById(cSaved.NId + 1, "X", "<p/>"));

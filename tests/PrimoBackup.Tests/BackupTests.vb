@@ -114,6 +114,22 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub Watchdog_keeps_the_program_while_Primo_runs_and_ends_it_after()
+        Using p As New PrimoRoot()
+            p.Configure("VEREXE=T")
+            Dim host = p.StartHost()
+            Dim program = p.StartProgram()
+            Assert.True(PrimoRoot.WaitFor(Function() p.ParLocValue("SETTINGLASTBACKUPFILE").Length > 0), p.Log())
+            Thread.Sleep(2000)
+            Assert.False(program.HasExited)
+            host.Kill()
+            host.WaitForExit()
+            ' another Primo on this machine (./run) keeps the program running
+            If Diagnostics.Process.GetProcessesByName("Primo").Length = 0 Then Assert.True(program.WaitForExit(30000), "still running")
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Contacts_extract_uploads_the_customers_encrypted()
         Using p As New PrimoRoot()
             p.Sql("INSERT INTO STARTCONTI (ANTIPCON, ANCODICE, ANDESCRI) VALUES ('C', 'BK1', 'Cliente backup'), ('F', 'BK2', 'Fornitore backup')")

@@ -126,7 +126,7 @@ Public Class PrimoRoot
     End Function
 
     ''' <summary>Starts the program from its folder, told the web service's address if one runs.</summary>
-    Public Sub StartProgram()
+    Public Function StartProgram() As Process
         For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
             Dim name = Path.GetFileName(f)
             If {"PrimoBackup.exe", "JetOleDb.", "JRO.", "Mono.Data.Sqlite.", "libkernel32.", "System."}.Any(Function(x) name.StartsWith(x)) Then File.Copy(f, Path.Combine(Bin, name))
@@ -134,7 +134,15 @@ Public Class PrimoRoot
         Dim config = Path.Combine(Bin, "PrimoBackup.exe.config")
         If webUrl.Length > 0 Then File.WriteAllText(config, File.ReadAllText(config).Replace("http://127.0.0.1:18768/parse.ashx", webUrl))
         servers.Add(Process.Start(New ProcessStartInfo("mono", "PrimoBackup.exe") With {.UseShellExecute = False, .WorkingDirectory = Bin}))
-    End Sub
+        Return servers.Last()
+    End Function
+
+    ''' <summary>Starts a process named Primo (a copy of sleep), as the host shows to the watchdog.</summary>
+    Public Function StartHost() As Process
+        File.Copy("/bin/sleep", Path.Combine(Root, "Primo"))
+        servers.Add(Process.Start(New ProcessStartInfo(Path.Combine(Root, "Primo"), "600") With {.UseShellExecute = False}))
+        Return servers.Last()
+    End Function
 
     ''' <summary>Waits up to a minute for the condition; False when it never held.</summary>
     Public Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean

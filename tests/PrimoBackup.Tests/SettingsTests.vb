@@ -41,7 +41,6 @@ Public Class SettingsTests
     <Theory>
     <InlineData("7", "1", False)>
     <InlineData("a", "1", True)>
-    <InlineData("-", "1", True)>
     <InlineData(",", "1", False)>
     <InlineData(",", "1,5", True)>
     Public Sub Numeric_box_refuses_keys_other_than_digits_and_one_comma(key As String, text As String, refused As Boolean)

@@ -13,7 +13,6 @@ Namespace MailUp
 Public Class MailUpClient
     Private ReadOnly m_ClientId As String
     Private ReadOnly m_ClientSecret As String
-    Private ReadOnly m_CallbackUri As String
 
     Public Property ConsoleEndpoint As String
     Public Property MailstatisticsEndpoint As String
@@ -21,12 +20,10 @@ Public Class MailUpClient
     Public Property AuthorizationEndpoint As String
     Public Property TokenEndpoint As String
     Public Property AccessToken As String
-    Public Property RefreshToken As String
 
     Public Sub New(ByVal clientId As String, ByVal clientSecret As String, ByVal callbackUri As String)
         m_ClientId = clientId
         m_ClientSecret = clientSecret
-        m_CallbackUri = callbackUri
     End Sub
 
     ''' <summary>
@@ -48,7 +45,6 @@ Public Class MailUpClient
         Dim answer As String = Send(TokenEndpoint, "POST", body, "application/x-www-form-urlencoded", "application/json", False)
         Dim tokens As Dictionary(Of String, Object) = New JavaScriptSerializer().DeserializeObject(answer)
         AccessToken = tokens("access_token").ToString()
-        If tokens.ContainsKey("refresh_token") Then RefreshToken = tokens("refresh_token").ToString()
     End Sub
 
     Public Function RetreiveAccessToken(ByVal username As String, ByVal password As String) As String

@@ -8,11 +8,13 @@ namespace TelmeRen.Tests
     /// <summary>
     /// The program reads its files from the current directory and keeps the paths it built the
     /// first time (log, staging file), so all tests share one program folder as current directory.
+    /// The program's WPF application (its log goes through the dispatcher) is the WpfOnMono stand-in.
     /// </summary>
     public sealed class ProgramFolder : IDisposable
     {
         public readonly string Dir = Path.Combine(Path.GetTempPath(), "telmeren_" + Guid.NewGuid().ToString("N"));
         private readonly string _oldDir = Environment.CurrentDirectory;
+        private readonly System.Windows.Application _app = new System.Windows.Application();
 
         public ProgramFolder()
         {
@@ -41,6 +43,7 @@ namespace TelmeRen.Tests
         public void Dispose()
         {
             Environment.CurrentDirectory = _oldDir;
+            _app.Shutdown();
             SqliteConnection.ClearAllPools();
             System.Data.SQLite.SQLiteConnection.ClearAllPools();
             try { Directory.Delete(Dir, true); } catch (IOException) { }

@@ -104,17 +104,33 @@ namespace TelmeRen.Tests
         }
 
         [Fact]
-        public void ParseDB_StagesNothingWhileTheLicenceServerDoesNotAnswer()
+        public void ParseDB_StopsAtTheLicenceCheck_WriteDBBehindItStagesAndStampsTheChangedEvents()
         {
-            string db = _folder.PrimoDb("UPDATE ANA_AZIENDE SET AZCODWEB='W-START' WHERE AZCODAZI='START';");
+            string db = _folder.PrimoDb("UPDATE ANA_AZIENDE SET AZCODWEB='W-START' WHERE AZCODAZI='START';" +
+                "UPDATE STARTCAL_EVENTI_DEL SET IDSYNCROCALEND='d20261120t9fd2', LastSyncroDateTime='2026-12-01 10:00:00' WHERE EventID=2;");
             string parGen = Path.Combine(_folder.Dir, "ParGen.cnf");
             File.WriteAllText(parGen, "[CONN_SQL]\nTYPE=0\nPATH_DB=" + db + "\n[AZIENDA]\nCODICE_ULTIMA_USATA=START\n");
             CyvevioDB.myParGenConfig = parGen;
 
             Assert.False(CyvevioParser.ParseDB());
-
+            Assert.Contains("verifica licenza", File.ReadAllText(Directory.GetFiles(Path.Combine(_folder.Dir, "Log"))[0]));
             Assert.Equal(DBNull.Value, ProgramFolder.Exec(db, "SELECT IDSYNCROCALEND FROM STARTCAL_EVENTI WHERE EventID=1"));
-            Assert.Equal(DBNull.Value, ProgramFolder.Exec(db, "SELECT LastSyncroDateTime FROM STARTCAL_EVENTI WHERE EventID=1"));
+
+            // Behind a passed check ParseDB goes on with its open Primo database and company as below.
+            const BindingFlags Static = BindingFlags.NonPublic | BindingFlags.Static;
+            var dm = (ExpDataManager)typeof(CyvevioParser).GetField("accessoDatabase", Static).GetValue(null);
+            dm.BuildConnectString(DbConfig.ConnStr);
+            dm.SetSqliteConnection();
+            dm.ConnectLiteDB("syncrgcevent.sqlite", Environment.CurrentDirectory + "\\DB");
+            Assert.True(dm.WriteIDGoogleEvent(dm.m_ConnectionLocal, "START"));
+            var events = dm.ReadAllEvents(dm.m_ConnectionLocal, "START", DateTime.Now.ToString("yyyy-MM-dd 00:00:01"), false);
+            Assert.True((bool)typeof(CyvevioParser).GetMethod("WriteDB", Static).Invoke(null, new object[] { events, "0", false }));
+
+            string staged = "SELECT SyncroGoogleID || ' ' || SyncroOperation || ' ' || SyncroDatetime FROM SyncroEvents WHERE EventId=";
+            string stamped = " || ' ' || LastSyncroDateTime FROM STARTCAL_EVENTI";
+            string lite = Path.Combine(_folder.Dir, "DB", "syncrgcevent.sqlite");
+            Assert.Equal(ProgramFolder.Exec(db, "SELECT IDSYNCROCALEND || ' 0'" + stamped + " WHERE EventID=1"), ProgramFolder.Exec(lite, staged + "1"));
+            Assert.Equal(ProgramFolder.Exec(db, "SELECT IDSYNCROCALEND || ' 1'" + stamped + "_DEL WHERE EventID=2"), ProgramFolder.Exec(lite, staged + "2"));
         }
 
         [Fact]

@@ -1,5 +1,6 @@
 // Stand-in for WPF's PresentationFramework under mono (see the .csproj): the application object the parts'
-// App classes derive from, and MessageBox, which writes its text to the error output and answers OK.
+// App classes derive from (a DispatcherObject of mono's WindowsBase, as in WPF), and MessageBox, which writes
+// its text to the error output and answers OK.
 namespace System.Windows
 {
     public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2, Yes = 6, No = 7 }
@@ -26,11 +27,15 @@ namespace System.Windows
     /// <summary>Base of the parts' windows (010_BralaVel), so that classes holding one load; no window is shown.</summary>
     public class Window { }
 
-    public class Application
+    public class Application : Threading.DispatcherObject
     {
         public static Application Current { get; private set; }
 
-        public Application() { Current = this; }
+        public Application()
+        {
+            Current = this;
+            _ = Threading.Dispatcher.CurrentDispatcher; // WPF's DispatcherObject makes it; mono's only looks it up
+        }
 
         public void Shutdown() { if (Current == this) Current = null; }
     }

@@ -38,8 +38,6 @@ def refuse_licence(method, parts, body):
 
 
 def ebilling(method, parts, body):
-    if not os.path.exists(os.path.join(os.path.dirname(os.path.abspath(__file__)), "ebilling.py")):
-        raise ApiError(404, "E-Billing is not served here")
     import ebilling as mod
     return mod.handle(method, parts, body, DATA)
 

@@ -44,6 +44,9 @@ namespace PRIMOGetWeb.Tests
             File.Copy(Path.Combine(Bin, "Primo.exe"), Path.Combine(Root, "Primo.exe"));
             File.WriteAllText(Path.Combine(Root, "ParGen.cnf"), File.ReadAllText(Path.Combine(Repo, "stubs", "Primo", "ParGen.cnf")).Replace("@ROOT@", Root));
             Environment.CurrentDirectory = Bin;
+            // Opens this process's X display before any program of the tests: the X server resets when its
+            // last client leaves, and a connection made during the reset fails.
+            new System.Windows.Forms.Control().Dispose();
         }
 
         public static string Db => Path.Combine(Root, "DB", "Primo.mdb");

@@ -76,9 +76,12 @@ namespace PRIMOGetWeb.Tests
                 p.WaitForExit();
             }
             if (Process.GetProcessesByName("Primo").Length == 0)
-                // Under mono CloseMainWindow on its own process can send SIGTERM: caught here, so the test host lives on.
-                using (new Mono.Unix.UnixSignal(Mono.Unix.Native.Signum.SIGTERM))
+                // Under mono CloseMainWindow on its own process sends SIGTERM: caught here until it has come, so the test host lives on.
+                using (var term = new Mono.Unix.UnixSignal(Mono.Unix.Native.Signum.SIGTERM))
+                {
                     Assert.True(Program.ControlMainProcessExecuteProcedure(true));
+                    for (int i = 0; i < 50 && term.Count == 0; i++) System.Threading.Thread.Sleep(100);
+                }
         }
 
         [Fact]

@@ -17,12 +17,6 @@ abstract class JetFunction : SqliteFunction
     protected static bool AnyNull(object[] a) { foreach (var v in a) if (Null(v)) return true; return false; }
 }
 
-[SqliteFunction(Name = "JLEFT", Arguments = 2, FuncType = FunctionType.Scalar)]
-class JLeft : JetFunction { public override object Invoke(object[] a) { if (AnyNull(a)) return DBNull.Value; var s = Str(a[0]); return s.Substring(0, (int)Math.Min(s.Length, Long(a[1]))); } }
-
-[SqliteFunction(Name = "JRIGHT", Arguments = 2, FuncType = FunctionType.Scalar)]
-class JRight : JetFunction { public override object Invoke(object[] a) { if (AnyNull(a)) return DBNull.Value; var s = Str(a[0]); int n = (int)Math.Min(s.Length, Long(a[1])); return s.Substring(s.Length - n); } }
-
 [SqliteFunction(Name = "JINSTR", Arguments = -1, FuncType = FunctionType.Scalar)]
 class JInStr : JetFunction
 {
@@ -35,9 +29,6 @@ class JInStr : JetFunction
         return (long)(CultureInfo.CurrentCulture.CompareInfo.IndexOf(Str(s1), Str(s2), start - 1, CompareOptions.IgnoreCase) + 1);
     }
 }
-
-[SqliteFunction(Name = "JNZ", Arguments = -1, FuncType = FunctionType.Scalar)]
-class JNz : JetFunction { public override object Invoke(object[] a) => !Null(a[0]) ? a[0] : a.Length > 1 ? a[1] : ""; }
 
 [SqliteFunction(Name = "JSWITCH", Arguments = -1, FuncType = FunctionType.Scalar)]
 class JSwitch : JetFunction
@@ -52,44 +43,11 @@ class JSwitch : JetFunction
 [SqliteFunction(Name = "JISNULL", Arguments = 1, FuncType = FunctionType.Scalar)]
 class JIsNull : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? 1L : 0L; }
 
-[SqliteFunction(Name = "JSPACE", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JSpace : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : new string(' ', (int)Long(a[0])); }
-
 [SqliteFunction(Name = "JCSTR", Arguments = 1, FuncType = FunctionType.Scalar)]
 class JCStr : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Str(a[0]); }
 
-[SqliteFunction(Name = "JCLNG", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JCLng : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Long(a[0]); }
-
-[SqliteFunction(Name = "JCDBL", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JCDbl : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Dbl(a[0]); }
-
-[SqliteFunction(Name = "JCBOOL", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JCBool : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Bool(a[0]) ? 1L : 0L; }
-
-[SqliteFunction(Name = "JCDATE", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JCDate : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Iso(Date(a[0])); }
-
 [SqliteFunction(Name = "JDATEVALUE", Arguments = 1, FuncType = FunctionType.Scalar)]
 class JDateValue : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : Iso(Date(a[0]).Date); }
-
-[SqliteFunction(Name = "JDATESERIAL", Arguments = 3, FuncType = FunctionType.Scalar)]
-class JDateSerial : JetFunction { public override object Invoke(object[] a) => AnyNull(a) ? (object)DBNull.Value : Iso(new DateTime((int)Long(a[0]), 1, 1).AddMonths((int)Long(a[1]) - 1).AddDays(Long(a[2]) - 1)); }
-
-[SqliteFunction(Name = "JYEAR", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JYear : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : (long)Date(a[0]).Year; }
-
-[SqliteFunction(Name = "JMONTH", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JMonth : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : (long)Date(a[0]).Month; }
-
-[SqliteFunction(Name = "JDAY", Arguments = 1, FuncType = FunctionType.Scalar)]
-class JDay : JetFunction { public override object Invoke(object[] a) => Null(a[0]) ? (object)DBNull.Value : (long)Date(a[0]).Day; }
-
-[SqliteFunction(Name = "JNOW", Arguments = 0, FuncType = FunctionType.Scalar)]
-class JNow : JetFunction { public override object Invoke(object[] a) => Iso(DateTime.Now); }
-
-[SqliteFunction(Name = "JDATE", Arguments = 0, FuncType = FunctionType.Scalar)]
-class JDate : JetFunction { public override object Invoke(object[] a) => Iso(DateTime.Today); }
 
 [SqliteFunction(Name = "JDATEADD", Arguments = 3, FuncType = FunctionType.Scalar)]
 class JDateAdd : JetFunction
@@ -109,27 +67,6 @@ class JDateAdd : JetFunction
             case "n": return Iso(d.AddMinutes(n));
             case "s": return Iso(d.AddSeconds(n));
             default: return Iso(d.AddDays(n)); // d, y, w
-        }
-    }
-}
-
-[SqliteFunction(Name = "JDATEDIFF", Arguments = -1, FuncType = FunctionType.Scalar)]
-class JDateDiff : JetFunction
-{
-    public override object Invoke(object[] a)
-    {
-        if (Null(a[0]) || Null(a[1]) || Null(a[2])) return DBNull.Value;
-        DateTime d1 = Date(a[1]), d2 = Date(a[2]);
-        switch (Str(a[0]).ToLowerInvariant())
-        {
-            case "yyyy": return (long)(d2.Year - d1.Year);
-            case "q": return (long)((d2.Year * 12 + d2.Month - 1) / 3 - (d1.Year * 12 + d1.Month - 1) / 3);
-            case "m": return (long)(d2.Year * 12 + d2.Month - d1.Year * 12 - d1.Month);
-            case "ww": case "w": return (long)((d2.Date - d1.Date).TotalDays / 7);
-            case "h": return (long)(new DateTime(d2.Year, d2.Month, d2.Day, d2.Hour, 0, 0) - new DateTime(d1.Year, d1.Month, d1.Day, d1.Hour, 0, 0)).TotalHours;
-            case "n": return (long)(new DateTime(d2.Year, d2.Month, d2.Day, d2.Hour, d2.Minute, 0) - new DateTime(d1.Year, d1.Month, d1.Day, d1.Hour, d1.Minute, 0)).TotalMinutes;
-            case "s": return (long)(d2 - d1).TotalSeconds;
-            default: return (long)(d2.Date - d1.Date).TotalDays;
         }
     }
 }

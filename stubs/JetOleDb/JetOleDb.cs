@@ -73,13 +73,7 @@ public sealed class OleDbConnection : DbConnection
         OnStateChange(new StateChangeEventArgs(ConnectionState.Open, ConnectionState.Closed));
     }
 
-    public new OleDbTransaction BeginTransaction() => (OleDbTransaction)BeginDbTransaction(IsolationLevel.Unspecified);
-    public new OleDbTransaction BeginTransaction(IsolationLevel level) => (OleDbTransaction)BeginDbTransaction(level);
-    protected override DbTransaction BeginDbTransaction(IsolationLevel level)
-    {
-        if (conn == null) throw new InvalidOperationException("BeginTransaction requires an open and available Connection.");
-        return new OleDbTransaction(this, conn.BeginTransaction());
-    }
+    protected override DbTransaction BeginDbTransaction(IsolationLevel level) => throw new NotSupportedException();
 
     public override void ChangeDatabase(string databaseName) => throw new NotSupportedException();
     public new OleDbCommand CreateCommand() => new OleDbCommand { Connection = this };
@@ -105,18 +99,6 @@ public sealed class OleDbConnection : DbConnection
     }
 
     protected override void Dispose(bool disposing) { if (disposing) Close(); base.Dispose(disposing); }
-}
-
-public sealed class OleDbTransaction : DbTransaction
-{
-    readonly OleDbConnection owner;
-    internal readonly SqliteTransaction Inner;
-    internal OleDbTransaction(OleDbConnection c, SqliteTransaction t) { owner = c; Inner = t; }
-    public new OleDbConnection Connection => owner;
-    protected override DbConnection DbConnection => owner;
-    public override IsolationLevel IsolationLevel => IsolationLevel.ReadCommitted;
-    public override void Commit() => Inner.Commit();
-    public override void Rollback() => Inner.Rollback();
 }
 
 public sealed class OleDbParameter : DbParameter
@@ -179,7 +161,6 @@ public sealed class OleDbCommand : DbCommand
     public OleDbCommand() { }
     public OleDbCommand(string commandText) { CommandText = commandText; }
     public OleDbCommand(string commandText, OleDbConnection connection) { CommandText = commandText; Connection = connection; }
-    public OleDbCommand(string commandText, OleDbConnection connection, OleDbTransaction transaction) : this(commandText, connection) { Transaction = transaction; }
 
     public override string CommandText { get; set; } = "";
     public override int CommandTimeout { get; set; } = 30;
@@ -187,10 +168,9 @@ public sealed class OleDbCommand : DbCommand
     public override bool DesignTimeVisible { get; set; }
     public override UpdateRowSource UpdatedRowSource { get; set; }
     public new OleDbConnection Connection { get; set; }
-    public new OleDbTransaction Transaction { get; set; }
     public new OleDbParameterCollection Parameters => parameters;
     protected override DbConnection DbConnection { get => Connection; set => Connection = (OleDbConnection)value; }
-    protected override DbTransaction DbTransaction { get => Transaction; set => Transaction = (OleDbTransaction)value; }
+    protected override DbTransaction DbTransaction { get; set; }
     protected override DbParameterCollection DbParameterCollection => parameters;
 
     public override void Cancel() { }
@@ -341,10 +321,6 @@ public sealed class OleDbDataAdapter : DbDataAdapter
     public OleDbDataAdapter() { }
     public OleDbDataAdapter(OleDbCommand selectCommand) { SelectCommand = selectCommand; }
     public OleDbDataAdapter(string selectCommandText, OleDbConnection selectConnection) { SelectCommand = new OleDbCommand(selectCommandText, selectConnection); }
-    public OleDbDataAdapter(string selectCommandText, string selectConnectionString) { SelectCommand = new OleDbCommand(selectCommandText, new OleDbConnection(selectConnectionString)); }
 
     public new OleDbCommand SelectCommand { get => (OleDbCommand)base.SelectCommand; set => base.SelectCommand = value; }
-    public new OleDbCommand InsertCommand { get => (OleDbCommand)base.InsertCommand; set => base.InsertCommand = value; }
-    public new OleDbCommand UpdateCommand { get => (OleDbCommand)base.UpdateCommand; set => base.UpdateCommand = value; }
-    public new OleDbCommand DeleteCommand { get => (OleDbCommand)base.DeleteCommand; set => base.DeleteCommand = value; }
 }

@@ -41,7 +41,7 @@ static class JetSql
             {
                 while (j < n && (char.IsLetterOrDigit(sql[j]) || sql[j] == '_' || sql[j] == '@' || sql[j] == '$')) j++;
                 string w = sql.Substring(i, j - i);
-                t.Add(c != '@' ? new Tok('i', w) : w.StartsWith("@@") ? new Tok('i', "last_insert_rowid()") : new Tok('p', "?"));
+                t.Add(c != '@' ? new Tok('i', w) : new Tok('p', "?"));
             }
             else if (char.IsDigit(c) || (c == '.' && j < n && char.IsDigit(sql[j]))) { while (j < n && (char.IsDigit(sql[j]) || sql[j] == '.')) j++; t.Add(new Tok('n', sql.Substring(i, j - i))); }
             else if ((c == '<' || c == '>' || c == '!') && j < n && (sql[j] == '=' || sql[j] == '>')) { j++; t.Add(new Tok('o', sql.Substring(i, 2))); }
@@ -53,12 +53,8 @@ static class JetSql
 
     static readonly Dictionary<string, string> Functions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
     {
-        ["MID"] = "SUBSTR", ["LEN"] = "LENGTH", ["UCASE"] = "UPPER", ["LCASE"] = "LOWER",
-        ["LEFT"] = "JLEFT", ["RIGHT"] = "JRIGHT", ["INSTR"] = "JINSTR", ["FORMAT"] = "JFORMAT", ["NZ"] = "JNZ",
-        ["SWITCH"] = "JSWITCH", ["ISNULL"] = "JISNULL", ["SPACE"] = "JSPACE", ["CSTR"] = "JCSTR", ["CINT"] = "JCLNG", ["CLNG"] = "JCLNG",
-        ["CDBL"] = "JCDBL", ["CBOOL"] = "JCBOOL", ["CDATE"] = "JCDATE", ["DATEVALUE"] = "JDATEVALUE", ["DATEADD"] = "JDATEADD",
-        ["DATEDIFF"] = "JDATEDIFF", ["DATESERIAL"] = "JDATESERIAL", ["YEAR"] = "JYEAR", ["MONTH"] = "JMONTH", ["DAY"] = "JDAY",
-        ["NOW"] = "JNOW", ["DATE"] = "JDATE",
+        ["MID"] = "SUBSTR", ["LEN"] = "LENGTH", ["INSTR"] = "JINSTR", ["FORMAT"] = "JFORMAT", ["SWITCH"] = "JSWITCH",
+        ["ISNULL"] = "JISNULL", ["CSTR"] = "JCSTR", ["DATEVALUE"] = "JDATEVALUE", ["DATEADD"] = "JDATEADD",
     };
 
     static int Next(List<Tok> t, int i) { do i++; while (i < t.Count && t[i].K == ' '); return i; }
@@ -86,8 +82,6 @@ static class JetSql
                 string u = k.S.ToUpperInvariant();
                 if (u == "TRUE") t[i] = new Tok('n', "1");
                 else if (u == "FALSE") t[i] = new Tok('n', "0");
-                else if (u == "DISTINCTROW") t[i] = new Tok('i', "DISTINCT");
-                else if (u == "MOD") t[i] = new Tok('o', "%");
                 else if (u == "DELETE" && IsOp(t, Next(t, i), "*")) t[Next(t, i)] = new Tok(' ', "");
                 else if (u == "ON" && Is(t, Prev(t, Prev(t, i)), "INDEX") && Is(t, Prev(t, Prev(t, Prev(t, i))), "DROP")) { t[Next(t, i)] = new Tok(' ', ""); t[i] = new Tok(' ', ""); } // DROP INDEX x ON t
                 else if (Functions.TryGetValue(u, out var f) && IsOp(t, Next(t, i), "(") && !IsOp(t, Prev(t, i), ".")) t[i] = new Tok('i', f);

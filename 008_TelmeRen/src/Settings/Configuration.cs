@@ -330,10 +330,7 @@ namespace TelmeRen.Settings
                 xmlWriter.WriteString(st.EnableLog.ToString());
                 xmlWriter.WriteEndElement();
 
-                // Because of the trailing space in "AddDayList ", the XML writer is expected to
-                // reject the name and throw, leaving the XML file unfinished and skipping the INI
-                // update below.
-                xmlWriter.WriteStartElement("AddDayList ");
+                xmlWriter.WriteStartElement("AddDayList");
                 xmlWriter.WriteString(st.AddDayList.ToString());
                 xmlWriter.WriteEndElement();
 

@@ -1,5 +1,5 @@
--- The local database of BralaVel (ptData.s3db, SQLite): made from this file beside the program
--- when missing. Dates and times are kept as text in the culture's short formats.
+-- The local database of BralaVel (ptData.s3db, SQLite): made once from this file and shipped
+-- beside the program. Dates and times are kept as text in the culture's short formats.
 CREATE TABLE tblAzienda (
   tblAzienda_ID INTEGER PRIMARY KEY AUTOINCREMENT, tblAzienda_csNome TEXT, tblAzienda_csUser TEXT, tblAzienda_csPwd TEXT,
   tblAzienda_csCell TEXT, tblAzienda_csIdPrimo TEXT, tblAzienda_bCreditoEstero BIT, tblAzienda_bAbilit BIT,

@@ -930,12 +930,12 @@ namespace BralaVel
                             Hide_Click(null, null);
                         }
 
-                        ePrimoStatus = CPTInviiMngr.InsertInvio(cInvioFallito.CsCellCompleti, cInvioFallito.CsIdSMS, cInvioFallito.CsCodCli, 0, cInvioFallito.CsIdAzienda, cInvioFallito.CsDataInvio, cInvioFallito.CsOraInvio, cInvioFallito.CsTypeSms, cInvioFallito.CsDescCli, cInvioFallito.EStatoInvio, cInvioFallito.CsTesto, cInvioFallito.CsCampagna);
+                        ePrimoStatus = CPTInviiMngr.InsertInvio(cInvioFallito.CsCellCompleti, cInvioFallito.CsIdSMS, cInvioFallito.CsCodCli, 0, cInvioFallito.CsIdAzienda, cInvioFallito.CsDataInvio, cInvioFallito.CsOraInvioPrimo, cInvioFallito.CsTypeSms, cInvioFallito.CsDescCli, cInvioFallito.EStatoInvio, cInvioFallito.CsTesto, cInvioFallito.CsCampagna);
                         // The insert is tried a second time before the user is warned.
                         if (ePrimoStatus != eStato.SUCCESS)
                         {
                             // Secondo tentativo di inserimento
-                            ePrimoStatus = CPTInviiMngr.InsertInvio(cInvioFallito.CsCellCompleti, cInvioFallito.CsIdSMS, cInvioFallito.CsCodCli, 0, cInvioFallito.CsIdAzienda, cInvioFallito.CsDataInvio, cInvioFallito.CsOraInvio, cInvioFallito.CsTypeSms, cInvioFallito.CsDescCli, cInvioFallito.EStatoInvio, cInvioFallito.CsTesto, cInvioFallito.CsCampagna);
+                            ePrimoStatus = CPTInviiMngr.InsertInvio(cInvioFallito.CsCellCompleti, cInvioFallito.CsIdSMS, cInvioFallito.CsCodCli, 0, cInvioFallito.CsIdAzienda, cInvioFallito.CsDataInvio, cInvioFallito.CsOraInvioPrimo, cInvioFallito.CsTypeSms, cInvioFallito.CsDescCli, cInvioFallito.EStatoInvio, cInvioFallito.CsTesto, cInvioFallito.CsCampagna);
                             Debug.Assert(ePrimoStatus == eStato.SUCCESS);
                             if (ePrimoStatus != eStato.SUCCESS)
                             {

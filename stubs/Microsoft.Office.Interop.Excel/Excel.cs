@@ -1,6 +1,8 @@
 // Stand-in for the Excel interop assembly: an Application whose workbooks hold worksheets with
 // cells, bold/size fonts and a standard column width, saved to a file through ClosedXML (always
 // in the Open XML workbook format, whatever the extension). Only the members 010_BralaVel calls.
+// Its objects are plain .NET objects, not COM objects: mono makes one only through CoCreateInstance
+// of ole32.dll, which it looks for in its own and the system's folders alone.
 using System.IO;
 using ClosedXML.Excel;
 

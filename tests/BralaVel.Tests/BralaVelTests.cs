@@ -3,12 +3,15 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.IO;
 using System.Linq;
+using System.Runtime.InteropServices;
 using BralaVel.Class;
 using BralaVel.DbMngr;
 using BralaVel.Status;
 using BralaVel.Support;
+using ClosedXML.Excel;
 using SMStrend;
 using Xunit;
+using Excel = Microsoft.Office.Interop.Excel;
 
 namespace BralaVel.Tests
 {
@@ -108,7 +111,7 @@ namespace BralaVel.Tests
         [Fact]
         public void SmsTickSendsWithinCreditAndRequeuesTheRest()
         {
-            using (new Gateway(GATEWAY))
+            using (var cGateway = new Gateway(GATEWAY))
             using (var cEnv = new Env(Rows(0) + Sms("S7", "C1|Mario|3331111111;C2|Anna|3332222222;C3|Luca|3333333333;")))
             {
                 List<string> cNotDeleted;
@@ -140,7 +143,7 @@ namespace BralaVel.Tests
                 CPTInvii cClone = cInvio.CloneDestFalliti(string.Join(";", cNotSent));
                 Assert.Equal(eStato.SUCCESS, CPTInviiMngr.UpdateCellDest(cInvio));
                 Assert.Equal(eStato.SUCCESS, CPTInviiMngr.InsertInvio(cClone.CsCellCompleti, cClone.CsIdSMS, cClone.CsCodCli, 0, cClone.CsIdAzienda,
-                    cClone.CsDataInvio, cClone.CsOraInvio, cClone.CsTypeSms, cClone.CsDescCli, cClone.EStatoInvio, cClone.CsTesto, cClone.CsCampagna));
+                    cClone.CsDataInvio, cClone.CsOraInvioPrimo, cClone.CsTypeSms, cClone.CsDescCli, cClone.EStatoInvio, cClone.CsTesto, cClone.CsCampagna));
                 Assert.Equal(eStato.SUCCESS, CPTInviiMngr.UpdateStatoAsFallitoNoCred(cInvio));
                 var cRows = cEnv.Local("SELECT tblInvii_csIdSms, tblInvii_csCell, tblInvii_nStato FROM tblInvii ORDER BY tblInvii_ID");
                 Assert.Equal(new object[] { "S7", "C1|Mario|3331111111;C2|Anna|3332222222;", 4L }, cRows[0]);
@@ -149,6 +152,22 @@ namespace BralaVel.Tests
                 // The credit is gone: the gateway refuses the next send.
                 Assert.Equal(eStato.EX_SEND_SMS_NO_CREDIT, cSmsMngr.SendSms(cConn, cAzienda.CsCell, "3333333333", "x", "S8", DateTime.Now,
                     ref nSent, ref cStatus, ref nCredito, ref cNotSent));
+
+                // Credit added: the next run reads the re-queued row back, with the time of the first, and sends it.
+                cGateway.Dispose();
+                using (new Gateway(GATEWAY.Replace("2,", "5,")))
+                {
+                    Assert.Equal(eStato.SUCCESS, CPTInviiMngr.GetListInviiPendenti(CPTSuppDb.NMaxFallimenti, ref cListInvii));
+                    cInvio = cListInvii.Single();
+                    Assert.Equal(DateTime.Today, cInvio.CData);
+                    Assert.True(cSmsMngr.Login(ref cConn));
+                    nCredito = cAzienda.UpdateCredito();
+                    Assert.Equal(eStato.SUCCESS, cSmsMngr.SendSms(cConn, cAzienda.CsCell, cInvio.GetCellInvioSms(), cInvio.CsTesto, cInvio.CsIdSMS,
+                        cInvio.CData, ref nSent, ref cStatus, ref nCredito, ref cNotSent));
+                    Assert.Equal(1, nSent);
+                    Assert.Equal(4, nCredito);
+                    Assert.Equal(MessageStatus.SMSStatus.Delivered, cStatus.Single().Status);
+                }
             }
         }
 
@@ -232,6 +251,31 @@ namespace BralaVel.Tests
                 cSmtp.Dispose();
                 Assert.Equal(eStato.EX_SEND_EMAIL, CPTSendMail.SendEmailMarketing("<p/>", "a@b.it", "A", "c@d.it", "x", "", "", "127.0.0.1", nClosed.ToString(), "", false, out csError));
             }
+        }
+
+        [Fact]
+        public void ExcelExportSavesTheGridToAWorkbook()
+        {
+            // As PTSmsUC.OnBtnXls does (the grid itself is WPF): header in row 1, the rows below, saved as reportSms.xls in
+            // the current folder; the stand-in's objects are no COM objects, so the release step leaves them.
+            object misValue = System.Reflection.Missing.Value;
+            Excel.Application xlexcel = new Excel.ApplicationClass();
+            Excel.Workbook xlWorkBook = xlexcel.Workbooks.Add(misValue);
+            Excel.Worksheet xlWorkSheet = (Excel.Worksheet)xlWorkBook.Worksheets.get_Item(1);
+            xlWorkSheet.Cells[1, 1] = "Destinatario";
+            xlWorkSheet.Cells[2, 1] = "Mario Rossi";
+            xlWorkSheet.get_Range("a1", "g1").Font.Bold = true;
+            string csFileName = Path.GetFullPath("reportSms.xls");
+            xlWorkBook.SaveAs(csFileName, Excel.XlFileFormat.xlWorkbookNormal, misValue, misValue, misValue, misValue,
+                Excel.XlSaveAsAccessMode.xlExclusive, misValue, misValue, misValue, misValue, misValue);
+            xlWorkBook.Close(true, misValue, misValue);
+            xlexcel.Quit();
+            Assert.DoesNotContain(new object[] { xlWorkSheet, xlWorkBook, xlexcel }, Marshal.IsComObject);
+
+            using (var cFile = File.OpenRead(csFileName))
+            using (var cBook = new XLWorkbook(cFile))
+                Assert.Equal("Mario Rossi", cBook.Worksheet(1).Cell(2, 1).GetString());
+            File.Delete(csFileName);
         }
 
         [Fact]

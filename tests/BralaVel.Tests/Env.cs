@@ -21,8 +21,8 @@ namespace BralaVel.Tests
 
     /// <summary>
     /// A Primo database per test (the CREATE statements of stubs/Primo/primo.sql and the test's rows), opened by
-    /// the part through the Jet stand-in as the current document, and an empty ptData.s3db made from the part's
-    /// ptData.sql beside the program. The program's log goes next to the tests.
+    /// the part through the Jet stand-in as the current document, and the part's empty ptData.s3db copied
+    /// beside the program. The program's log goes next to the tests.
     /// </summary>
     sealed class Env : IDisposable
     {
@@ -47,8 +47,7 @@ namespace BralaVel.Tests
                 .Select(l => l.IndexOf("--") < 0 ? l : l.Substring(0, l.IndexOf("--"))));
             Exec(PrimoFile, string.Join(";\n", text.Split(';').Select(s => s.Trim())
                 .Where(s => s.StartsWith("CREATE", StringComparison.OrdinalIgnoreCase))) + ";" + rows);
-            File.Delete(PtData);
-            Exec(PtData, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ptData.sql")));
+            File.Copy(Path.Combine(Repo, "010_BralaVel", "src", "ptData.s3db"), PtData, true);
             App.g_cDoc = new CPTDocument
             {
                 CsDBType = "0",

@@ -762,7 +762,7 @@ namespace BralaVel.UserCtrl
                 xlWorkSheet.StandardWidth = 20;
 
                 String cXlsDir = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().CodeBase);
-                String csFileName = cXlsDir + "\\" + "reportSms.xls";
+                String csFileName = System.IO.Path.GetFullPath("reportSms.xls");
                 // xlWorkbookNormal saves in the .xls workbook format that matches the file
                 // extension.
                 xlWorkBook.SaveAs(csFileName, Excel.XlFileFormat.xlWorkbookNormal, misValue, misValue, misValue, misValue, Excel.XlSaveAsAccessMode.xlExclusive, misValue, misValue, misValue, misValue, misValue);
@@ -787,7 +787,8 @@ namespace BralaVel.UserCtrl
         {
             try
             {
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(obj))
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
                 obj = null;
             }
             catch (Exception ex)

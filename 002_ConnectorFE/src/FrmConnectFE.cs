@@ -857,6 +857,7 @@ namespace ConnectorFE
                                         ApriDatiGen = false;
                                         tableIVATemp = null;
                                         preTotale = 0;
+                                        imponibileBollo = 0;
 
                                         if (listInvoiceID == null)
                                             listInvoiceID = new List<long>();
@@ -1377,6 +1378,8 @@ namespace ConnectorFE
                                         // The summary list hangs on the detail line still open
                                         // from this invoice's first row. That reference is then
                                         // dropped, so later rows each get a new line object.
+                                        if (Body_DatiBeniServizi_ListDatiRiepilogo == null)
+                                            Body_DatiBeniServizi_ListDatiRiepilogo = new List<DatiBeniServizi_DatiRiepilogo>();
                                         Body_InvoiceBody_DatiBeniServizi.DatiRiepilogo = Body_DatiBeniServizi_ListDatiRiepilogo;
 
                                         ApriDatiGen = true;

@@ -7,7 +7,7 @@
 # Kept per company in DIR/ebilling/{ID}/store.json. Put in through the data folder, DIR/ebilling/{ID}/in/:
 #   *.json holding a received invoice {"FatturaElettronicaHeader": ..., "FatturaElettronicaBody": ...}
 #     becomes a change with State "Received" (or put {"State": "Received", "ExtState": ..., "ExtInfo":
-#     {"message": [...]}} for a received invoice in error);
+#     {"message": [...]}} for a received invoice in error: its "Json" is then an empty object);
 #   *.json holding {"BillId": "<serial>", "State": "Completed", "ExtState": "DELIVERY_RECEIPT_B2B",
 #     "ExtInfo": {"message": [...]}, "DeliveryDateTime": "..."} is a state change of a sent invoice
 #     (state names: CreatingXml XmlOk ReadyForSdi SendingToSdi WaitingCompletation Completed
@@ -68,7 +68,7 @@ def _take_inbox(folder, st, company):
                 item["BillId"] = str(bill)
             if sent:
                 item["Id"] = sent[-1]["Id"]
-            _add(st, company, item, sent[-1]["Doc"] if sent else None)
+            _add(st, company, item, sent[-1]["Doc"] if sent else ({} if item.get("State") == "Received" else None))
         os.rename(path, path + ".done")
 
 

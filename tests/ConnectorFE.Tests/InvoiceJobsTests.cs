@@ -60,17 +60,19 @@ namespace ConnectorFE.Tests
             using (var web = new Web())
             {
                 // 1: two instalments, no carrier; 2: a carrier code with no carrier row, no instalments,
-                // VAT-exempt over the stamp threshold; 3: not ready. The seller has no VAT number.
+                // VAT-exempt over the stamp threshold; 3: not ready; 4: 22% after 2; 5: no VAT totals, after
+                // a sent one. The seller has no VAT number.
                 var form = Activated(web, Invoice(1, "C1", "", 2, 100, 22, "22", 100) + Invoice(2, "C2", "VX", 2, 150, 0, "E10", 100, 50) + Invoice(3, "C1", "", 1, 10, 0, "E10", 10) +
+                    Invoice(4, "C2", "", 2, 100, 22, "22", 100) + Invoice(5, "C2", "", 2, 10, 0, "22", 10) + "DELETE FROM STARTDOC_TOTA WHERE MVSERIAL=5;" +
                     "INSERT INTO STARTDOC_RATE (RTSERIAL, RTNUMRAT, RTIMPRAT, RTDATRAT, RTTIPPAG) VALUES (1, 1, 61, '2026-12-31 00:00:00', 'BB'), (1, 2, 61, '2027-01-31 00:00:00', 'BB');");
                 if (Directory.Exists("ExportFile")) Directory.Delete("ExportFile", true);
 
                 Assert.True(form.Invoice_Procedure(true));
 
-                Assert.Equal("3 3 1", string.Join(" ", Enumerable.Range(1, 3).Select(i => Env.Scalar(db, "SELECT MVSTATFE FROM STARTDOC_MAST WHERE MVSERIAL=" + i))));
-                Assert.Equal(new[] { "jex_FE1_", "jex_FE2_" }, Directory.GetFiles("ExportFile").Select(f => Path.GetFileName(f).Substring(0, 8)).OrderBy(f => f));
+                Assert.Equal("3 3 1 3 3", string.Join(" ", Enumerable.Range(1, 5).Select(i => Env.Scalar(db, "SELECT MVSTATFE FROM STARTDOC_MAST WHERE MVSERIAL=" + i))));
+                Assert.Equal(new[] { "jex_FE1_", "jex_FE2_", "jex_FE4_", "jex_FE5_" }, Directory.GetFiles("ExportFile").Select(f => Path.GetFileName(f).Substring(0, 8)).OrderBy(f => f));
                 var docs = Stored(web);
-                Assert.Equal(new[] { "1", "2" }, docs.Select(d => (string)d["BillId"]));
+                Assert.Equal(new[] { "1", "2", "4", "5" }, docs.Select(d => (string)d["BillId"]));
                 var first = docs[0]["Doc"];
                 Assert.Null(first["FatturaElettronicaHeader"]["CedentePrestatore"]["DatiAnagrafici"]["IdFiscaleIVA"]);
                 Assert.Equal(2, first["FatturaElettronicaBody"]["DatiPagamento"]["DettaglioPagamento"].Count());
@@ -78,6 +80,8 @@ namespace ConnectorFE.Tests
                 Assert.Null(second["DatiPagamento"]["DettaglioPagamento"]);
                 Assert.Equal(2, second["DatiBeniServizi"]["DettaglioLinee"].Count());
                 Assert.Equal("SI", (string)second["DatiGenerali"]["DatiGeneraliDocumento"]["DatiBollo"]["BolloVirtuale"]);
+                Assert.Null(docs[2]["Doc"]["FatturaElettronicaBody"]["DatiGenerali"]["DatiGeneraliDocumento"]["DatiBollo"]["BolloVirtuale"]);
+                Assert.Empty(docs[3]["Doc"]["FatturaElettronicaBody"]["DatiBeniServizi"]["DatiRiepilogo"]);
             }
         }
 
@@ -106,20 +110,22 @@ namespace ConnectorFE.Tests
                 File.WriteAllText(Path.Combine(inbox, "a.json"), "{\"BillId\": \"1\", \"State\": \"Completed\", \"ExtState\": \"DELIVERY_RECEIPT_B2B\", \"ExtInfo\": {\"message\": [\"Consegnata\"]}, \"DeliveryDateTime\": \"2026-12-03 10:00:00\"}");
                 File.WriteAllText(Path.Combine(inbox, "b.json"), "{\"FatturaElettronicaHeader\": {\"CedentePrestatore\": {\"DatiAnagrafici\": {\"IdFiscaleIVA\": {\"IdPaese\": \"IT\", \"IdCodice\": \"11122233344\"}, \"CodiceFiscale\": \"11122233344\", \"Anagrafica\": {\"Denominazione\": \"Fornitore Spa\"}}}}," +
                     " \"FatturaElettronicaBody\": {\"DatiGenerali\": {\"DatiGeneraliDocumento\": {\"TipoDocumento\": \"TD01\", \"Data\": \"2026-11-30\", \"Numero\": \"77\", \"ImportoTotaleDocumento\": \"1234.50\"}}}}");
+                File.WriteAllText(Path.Combine(inbox, "c.json"), "{\"State\": \"Received\", \"ExtState\": \"NOT_VALID\", \"ExtInfo\": {\"message\": [\"File non valido\"]}}");
 
-                Assert.Equal("2", form.AskStateInvoice_OUT("0"));
+                Assert.Equal("3", form.AskStateInvoice_OUT("0"));
 
                 Assert.Equal("210 DELIVERY_RECEIPT_B2B", Env.Scalar(db, "SELECT MVSTATFE || ' ' || MVSTASDI FROM STARTDOC_MAST WHERE MVSERIAL=1"));
                 Assert.StartsWith("Consegnata", (string)Env.Scalar(db, "SELECT MV__INFO FROM STARTDOC_FE_INFO WHERE MVSERIAL=1"));
                 Assert.Equal("2026-12-03 10:00:00", Env.Scalar(db, "SELECT CAST(MVDELIVERYDATE AS TEXT) FROM STARTDOC_FE_INFO WHERE MVSERIAL=1"));
-                Assert.Equal("2", Env.Scalar(db, "SELECT NCNEXTTIMEIDFE FROM NUM_CONN"));
+                Assert.Equal("3", Env.Scalar(db, "SELECT NCNEXTTIMEIDFE FROM NUM_CONN"));
                 Assert.Equal("Fornitore Spa|11122233344|77|1234,50|Fattura", Env.Scalar(Path.Combine(Env.Dir, "DB", "WConnect.mdb"),
                     "SELECT F_Denominazione || '|' || F_PIVA || '|' || F_NroFattura || '|' || F_ImportoFattura || '|' || F_TipoDocumento FROM WEB_INVOICEIN WHERE F_WebSerial=2"));
                 Assert.Single(Directory.GetFiles("ExportFile", "IN_j_FE2_*"));
+                Assert.Equal("File non valido - |ERRORE", Env.Scalar(Path.Combine(Env.Dir, "DB", "WConnect.mdb"), "SELECT F_Denominazione || '|' || F_TipoDocumento FROM WEB_INVOICEIN WHERE F_WebSerial=3"));
 
                 // A refused request gives back "status-body" and leaves the bookmark where it was.
                 Assert.StartsWith("BadRequest-", form.AskStateInvoice_OUT("x"));
-                Assert.Equal("2", Env.Scalar(db, "SELECT NCNEXTTIMEIDFE FROM NUM_CONN"));
+                Assert.Equal("3", Env.Scalar(db, "SELECT NCNEXTTIMEIDFE FROM NUM_CONN"));
             }
         }
     }

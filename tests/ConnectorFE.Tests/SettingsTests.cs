@@ -29,7 +29,7 @@ namespace ConnectorFE.Tests
                 // No ParConnect.cnf: it is made with its defaults and the read fails.
                 File.Delete("ParConnect.cnf");
                 Assert.False(Configuration.ReadSettings());
-                Assert.Equal("60", Ini("TIMER", "ALL"));
+                Assert.Equal("60 2", Ini("TIMER", "ALL") + " " + Ini("TIMER", "BILLS"));
             }
             finally
             {

@@ -130,7 +130,7 @@ namespace ConnectorFE.SettingsINI
 
         /// <summary>
         /// An empty file is written first, because ReadFile needs the file to exist. Defaults are
-        /// then added: ALL 60, EVS 5, all flags F, a pause from 23:00:00 to 23:10:00, and an empty
+        /// then added: ALL 60, BILLS 2, all flags F, a pause from 23:00:00 to 23:10:00, and an empty
         /// PATH.
         /// </summary>
         private void CreateIni()
@@ -145,7 +145,7 @@ namespace ConnectorFE.SettingsINI
             IniData ini_data = parser.ReadFile(_iniPath);
             ini_data.Sections.AddSection("TIMER");
             ini_data["TIMER"].AddKey("ALL", "60");
-            ini_data["TIMER"].AddKey("EVS", "5");
+            ini_data["TIMER"].AddKey("BILLS", "2");
             ini_data.Sections.AddSection("AZIONE");
             ini_data["AZIONE"].AddKey("CLOSE", "F");
             ini_data["AZIONE"].AddKey("PAUSE", "F");

@@ -172,6 +172,8 @@ Partial Public Class FrmMailMarketing
             ' Mono's grid never raises CurrentCellDirtyStateChanged: a click on a box reaches the same handler.
             AddHandler DGVCustomer.CellContentClick, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
             AddHandler DGVFiltriSpeciali.CellContentClick, AddressOf DGVCustomer_CurrentCellDirtyStateChanged
+            ' Mono's grid never raises CellContentDoubleClick: a double click on a free address reaches the same handler.
+            AddHandler DGVSelectedMail.CellDoubleClick, AddressOf DGVSelectedMail_CellContentDoubleClick
 
             ToolTipAlert.SetToolTip(LblAlert, "ATTENZIONE! eMail con errori!")
             ToolTipAlert.SetToolTip(LblAlertFiltri, "ATTENZIONE! eMail con errori!")

@@ -416,6 +416,7 @@ Public Class FrmDoc
                     ' A toggle on a row with no tax code is reverted, so those rows stay
                     ' unselected.
                     gridView.CancelEdit()
+                    DirectCast(gridView.CurrentCell, DataGridViewCheckBoxCell).EditingCellValueChanged = False
 
                 End If
             End If

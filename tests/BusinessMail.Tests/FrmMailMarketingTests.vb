@@ -83,7 +83,9 @@ Public Class FrmMailMarketingTests
             Assert.False(form.LblWarningMail.Visible)
             Assert.Equal("", form.TxtMailLibero.Text)
 
-            root.Handle("DGVSelectedMail_CellContentDoubleClick", grid, New DataGridViewCellEventArgs(0, 0))
+            ' a double click on the first row, as the grid's mouse handling passes it on
+            GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
             Assert.Equal("gino@example.com", form.TxtMailLibero.Text)
             form.TxtMailLibero.Text = "gino.rossi@example.com"
             root.Handle("BtnAddMail_Click")

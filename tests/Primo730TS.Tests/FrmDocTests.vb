@@ -64,6 +64,8 @@ Public Class FrmDocTests
             Assert.Equal({True, False, True, False, True}, Checked(root))
             Assert.Equal("Selezionati: 3 - NON selezionati: 2", label.Text)
             ToggleRow(root.Grid, 3)
+            ' its box is drawn from its value (False) again
+            Assert.False(DirectCast(root.Grid.Rows(3).Cells("TSRIMB"), DataGridViewCheckBoxCell).EditingCellValueChanged)
             root.Grid.CurrentCell = root.Grid.Rows(0).Cells("ANDESCRI")
             Assert.Equal({True, False, True, False, True}, Checked(root))
 

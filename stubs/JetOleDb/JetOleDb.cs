@@ -229,11 +229,17 @@ public sealed class OleDbDataReader : DbDataReader
         {
             if (types != null) return types;
             var t = new Type[inner.FieldCount];
+            var whole = new List<int>(); // columns without declared type (SUM, expression) whose first row holds a whole number
             for (int i = 0; i < t.Length; i++)
             {
                 t[i] = JetSql.TypeOfDeclared(inner.GetDataTypeName(i));
-                if (t[i] == null) { t[i] = inner.GetFieldType(i); if (t[i] == typeof(long)) t[i] = typeof(int); }
+                if (t[i] == null) { t[i] = inner.GetFieldType(i); if (t[i] == typeof(long)) { t[i] = typeof(int); whole.Add(i); } }
             }
+            // Jet types such a column for all its rows: where a later row holds a fraction it is Double (the rows are read once more to see)
+            if (whole.Count > 0)
+                using (var c = (SqliteCommand)command.Clone())
+                using (var r = c.ExecuteReader())
+                    while (r.Read()) foreach (int i in whole) if (r.GetValue(i) is double) t[i] = typeof(double);
             return types = t;
         }
     }

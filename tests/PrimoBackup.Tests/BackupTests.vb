@@ -96,9 +96,13 @@ Public Class BackupTests
     Public Sub App_extract_is_uploaded_and_announced_to_the_web_service()
         Using p As New PrimoRoot()
             Dim day = DateTime.Today.AddDays(-1).ToString("yyyy-MM-dd HH:mm:ss")
+            ' the day before sums to a whole number (50), the day to 100 + 23.5
             p.Sql("INSERT INTO STARTTIP_DOC (TDTIPDOC, TDFLVEAC, TDMOVVAL, TDFATDIF, TDFLACCO, TDFORVAL) VALUES ('BKF', 'V', '+', 0, 'N', 0);" &
+                  "INSERT INTO STARTDOC_MAST (MVSERIAL, MVTIPDOC, MVFLVEAC, MVTIPCON, MVCODCON, MVDATDOC, MVANNULL) VALUES (90700, 'BKF', 'V', 'C', 'C1', '" & DateTime.Today.AddDays(-2).ToString("yyyy-MM-dd HH:mm:ss") & "', 0);" &
                   "INSERT INTO STARTDOC_MAST (MVSERIAL, MVTIPDOC, MVFLVEAC, MVTIPCON, MVCODCON, MVDATDOC, MVANNULL) VALUES (90701, 'BKF', 'V', 'C', 'C1', '" & day & "', 0);" &
-                  "INSERT INTO STARTDOC_DETT (MVSERIAL, CPROWNUM, MVCODART, MVVALRNT) VALUES (90701, 1, 'X', 123.5)")
+                  "INSERT INTO STARTDOC_DETT (MVSERIAL, CPROWNUM, MVCODART, MVVALRNT) VALUES (90700, 1, 'X', 50);" &
+                  "INSERT INTO STARTDOC_DETT (MVSERIAL, CPROWNUM, MVCODART, MVVALRNT) VALUES (90701, 1, 'X', 100);" &
+                  "INSERT INTO STARTDOC_DETT (MVSERIAL, CPROWNUM, MVCODART, MVVALRNT) VALUES (90701, 2, 'X', 23.5)")
             p.Configure("SYNCROFTP=" & p.StartFtp(), "SYNCRO=1", "UNLKDB=1", "APPDB=1")
             p.StartWeb()
             p.StartProgram()

@@ -1977,6 +1977,8 @@ Public Class FrmBackup
     ''' <param name="e">The <see cref="EventArgs" /> instance containing the event data.</param>
     Private Sub FrmBackup_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
 
+        ' A hidden form stays hidden: mono raises SizeChanged for it too and reads it as Normal.
+        If Not Me.Visible Then Exit Sub
         ' Minimizing hides the form and leaves only the tray icon; returning to Normal shows it
         ' again.
         If Me.WindowState = System.Windows.Forms.FormWindowState.Minimized Then
@@ -2010,6 +2012,8 @@ Public Class FrmBackup
 
     Private Sub FrmBackup_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 
+        ' Mono raises Load again whenever ShowInTaskbar rebuilds the window; INIParLoc is set by the first Load.
+        If INIParLoc IsNot Nothing Then Exit Sub
         ' Start the program minimized. 
         Me.WindowState = FormWindowState.Minimized
 
@@ -2348,7 +2352,8 @@ Public Class FrmBackup
     End Sub
 
     ''' <summary>
-    ''' Setting Normal raises SizeChanged, which shows the form and hides the tray icon.
+    ''' Show and Activate bring the hidden form back from the tray (setting Normal raises no
+    ''' SizeChanged for a hidden form) and the tray icon is hidden.
     ''' </summary>
     Private Sub NotifyIcon1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
 
@@ -2357,6 +2362,8 @@ Public Class FrmBackup
 
         ' Show TaskBar
         Me.ShowInTaskbar = True
+        Me.Show()
+        Me.Activate()
 
         Me.StartPosition = FormStartPosition.CenterScreen
 
@@ -2375,6 +2382,8 @@ Public Class FrmBackup
 
         ' Show TaskBar
         Me.ShowInTaskbar = True
+        Me.Show()
+        Me.Activate()
 
         Me.StartPosition = FormStartPosition.CenterScreen
 

@@ -761,7 +761,6 @@ namespace BralaVel.UserCtrl
                 range.Font.Size = 16;
                 xlWorkSheet.StandardWidth = 20;
 
-                String cXlsDir = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().CodeBase);
                 String csFileName = System.IO.Path.GetFullPath("reportSms.xls");
                 // xlWorkbookNormal saves in the .xls workbook format that matches the file
                 // extension.

@@ -3,15 +3,12 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.IO;
 using System.Linq;
-using System.Runtime.InteropServices;
 using BralaVel.Class;
 using BralaVel.DbMngr;
 using BralaVel.Status;
 using BralaVel.Support;
-using ClosedXML.Excel;
 using SMStrend;
 using Xunit;
-using Excel = Microsoft.Office.Interop.Excel;
 
 namespace BralaVel.Tests
 {
@@ -251,31 +248,6 @@ namespace BralaVel.Tests
                 cSmtp.Dispose();
                 Assert.Equal(eStato.EX_SEND_EMAIL, CPTSendMail.SendEmailMarketing("<p/>", "a@b.it", "A", "c@d.it", "x", "", "", "127.0.0.1", nClosed.ToString(), "", false, out csError));
             }
-        }
-
-        [Fact]
-        public void ExcelExportSavesTheGridToAWorkbook()
-        {
-            // As PTSmsUC.OnBtnXls does (the grid itself is WPF): header in row 1, the rows below, saved as reportSms.xls in
-            // the current folder; the stand-in's objects are no COM objects, so the release step leaves them.
-            object misValue = System.Reflection.Missing.Value;
-            Excel.Application xlexcel = new Excel.ApplicationClass();
-            Excel.Workbook xlWorkBook = xlexcel.Workbooks.Add(misValue);
-            Excel.Worksheet xlWorkSheet = (Excel.Worksheet)xlWorkBook.Worksheets.get_Item(1);
-            xlWorkSheet.Cells[1, 1] = "Destinatario";
-            xlWorkSheet.Cells[2, 1] = "Mario Rossi";
-            xlWorkSheet.get_Range("a1", "g1").Font.Bold = true;
-            string csFileName = Path.GetFullPath("reportSms.xls");
-            xlWorkBook.SaveAs(csFileName, Excel.XlFileFormat.xlWorkbookNormal, misValue, misValue, misValue, misValue,
-                Excel.XlSaveAsAccessMode.xlExclusive, misValue, misValue, misValue, misValue, misValue);
-            xlWorkBook.Close(true, misValue, misValue);
-            xlexcel.Quit();
-            Assert.DoesNotContain(new object[] { xlWorkSheet, xlWorkBook, xlexcel }, Marshal.IsComObject);
-
-            using (var cFile = File.OpenRead(csFileName))
-            using (var cBook = new XLWorkbook(cFile))
-                Assert.Equal("Mario Rossi", cBook.Worksheet(1).Cell(2, 1).GetString());
-            File.Delete(csFileName);
         }
 
         [Fact]

@@ -1816,9 +1816,9 @@ Public Class FrmBackup
 
         End If
 
-        ' Restoring the window raises SizeChanged, which shows the form from the tray.
+        ' The form comes out of the tray as from the tray menu: shown, activated, tray icon hidden.
         If isErrorWebServer Then
-            Me.WindowState = FormWindowState.Normal
+            mnuOpen_Click(Me, EventArgs.Empty)
         End If
 
         LblWaiting.Text = "Esito WebService: " & writeLogMessage

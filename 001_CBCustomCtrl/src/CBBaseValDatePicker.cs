@@ -159,9 +159,9 @@ namespace CBCustomCtrl
             // Chiamata alla funzione di validazione del campo
             CBValidateEngine.ValidateField(cDP, cDP.SelectedDate);
 
-            // Input is blocked when the field is not valid; with NotEmpty and no date yet
-            // selected, every keystroke is blocked.
-            if (!cDP.BIsValid)
+            // Input is blocked when the field is not valid; an empty date is not a reason to
+            // block, since the keystroke is what fills it.
+            if (!cDP.BIsValid && cDP.SelectedDate.HasValue)
                 e.Handled = true;
             else
                 e.Handled = false;

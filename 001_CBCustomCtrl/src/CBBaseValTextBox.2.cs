@@ -368,7 +368,7 @@ namespace CBCustomCtrl
                     nNewPos = this.SelectionStart;
 
                     //Se il cursore si trova alla fine devo spostarlo all'indietro
-                    if (nNewPos >= MAX_LENGHT_DATE)
+                    if (nNewPos >= MAX_LENGHT_DATE || nNewPos >= this.Text.Length)
                     {
                         nNewPos--;
                         this.SelectionStart = nNewPos;
@@ -389,13 +389,10 @@ namespace CBCustomCtrl
 
                     this.SelectionStart = nNewPos + 1;
 
-                    // When the text is shorter than the mask the keystroke is marked handled
-                    // because the digit has already been written into Text above.
-                    if (this.Text.Length < MAX_LENGHT_DATE)
-                    {
-                        e.Handled = true;
-                        return;
-                    }
+                    // The keystroke is marked handled because the digit has already been
+                    // written into Text above.
+                    e.Handled = true;
+                    return;
                 }
 
             }

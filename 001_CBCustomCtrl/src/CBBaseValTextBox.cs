@@ -25,7 +25,12 @@ namespace CBCustomCtrl
         /// Detail  = con sfondo grigio
         /// </summary>
         public static DependencyProperty ETypeProp =
-            DependencyProperty.Register("ETypeLabel", typeof(eType), typeof(TextBox));
+            DependencyProperty.Register("EType", typeof(eType), typeof(TextBox));
+
+        /// <summary>
+        /// Campo della proprieta' EType secondo la convenzione di denominazione
+        /// </summary>
+        public static DependencyProperty ETypeProperty = ETypeProp;
         
         /// <summary>
         /// Istanza privata del tipo di validazione

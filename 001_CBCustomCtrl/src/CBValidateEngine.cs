@@ -396,9 +396,8 @@ namespace CBCustomCtrl
                 switch (cCheckBox.EValidation)
                 {
                     case CBBaseValCheckBox.eValidation.Checked:
-                        // IsChecked.Value throws if the box is in the indeterminate (null) state;
-                        // that exception is logged and thrown again.
-                        if (!cCheckBox.IsChecked.Value)
+                        // The indeterminate (null) state counts as not checked.
+                        if (cCheckBox.IsChecked != true)
                         {
                             cCheckBox.BIsValid = Boolean.Parse("false");
                         }

@@ -297,7 +297,7 @@ namespace ConnectorFE.DBManager
                 case "INVOICE":
 
                     mSQLQuery = mSQLQuery + "  SELECT  ";
-                    mSQLQuery = mSQLQuery + ("   " + pCodAzienda + "DOC_MAST.MVSERIAL, " + pCodAzienda + "DOC_MAST.MVTIPDOC, " + pCodAzienda + "DOC_MAST.MVCATDOC,  STARTTIP_DOC.TDCODMIN AS TipoDocumento, " + pCodAzienda + "DOC_MAST.MVFLVEAC, " + pCodAzienda + "DOC_MAST.MVCODSEZ, " + pCodAzienda + "DOC_MAST.MVPRGSEZ,  " + pCodAzienda + "DOC_MAST.MVCODSEZTRA, " + pCodAzienda + "DOC_MAST.MVPRGSEZTRA, " + pCodAzienda + "DOC_MAST.MVDATSEZ, " + pCodAzienda + "DOC_MAST.MVNUMDOC, " +
+                    mSQLQuery = mSQLQuery + ("   " + pCodAzienda + "DOC_MAST.MVSERIAL, " + pCodAzienda + "DOC_MAST.MVTIPDOC, " + pCodAzienda + "DOC_MAST.MVCATDOC,  " + pCodAzienda + "TIP_DOC.TDCODMIN AS TipoDocumento, " + pCodAzienda + "DOC_MAST.MVFLVEAC, " + pCodAzienda + "DOC_MAST.MVCODSEZ, " + pCodAzienda + "DOC_MAST.MVPRGSEZ,  " + pCodAzienda + "DOC_MAST.MVCODSEZTRA, " + pCodAzienda + "DOC_MAST.MVPRGSEZTRA, " + pCodAzienda + "DOC_MAST.MVDATSEZ, " + pCodAzienda + "DOC_MAST.MVNUMDOC, " +
                     pCodAzienda + "DOC_MAST.MVALFDOC, " + pCodAzienda + "DOC_MAST.MVDATDOC, " + pCodAzienda + "DOC_MAST.MVANNDOC, " + pCodAzienda + "DOC_MAST.MVCAUCON, " + pCodAzienda + "DOC_MAST.MVTIPCON, " + pCodAzienda + "DOC_MAST.MVCODCON, " + pCodAzienda + "DOC_MAST.MVCODPAG, " +
                     pCodAzienda + "DOC_MAST.MVCODVAL, " + pCodAzienda + "DOC_MAST.MVIVACON, " + pCodAzienda + "DOC_MAST.MVCODTRA, " + pCodAzienda + "DOC_MAST.MVIVATRA, " +
                     pCodAzienda + "DOC_MAST.MVPERITR, " + pCodAzienda + "DOC_MAST.MVPRETRA, " + pCodAzienda + "DOC_MAST.MVORATRA, " + pCodAzienda + "DOC_MAST.MVDATTRA, " +
@@ -332,7 +332,7 @@ namespace ConnectorFE.DBManager
                     // Only sales invoices and credit notes to customers, with description rows
                     // excluded. The customer must not be flagged as exempt from e-invoicing, and
                     // the document type must be enabled for it.
-                    mSQLQuery = mSQLQuery + "WHERE (" + pCodAzienda + "DOC_MAST.MVCATDOC='FA' Or " + pCodAzienda + "DOC_MAST.MVCATDOC='NC')  AND (" + pCodAzienda + "DOC_MAST.MVFLVEAC='V') AND (STARTDOC_MAST.MVTIPCON='C')  AND (" + pCodAzienda + "DOC_DETT.MVTIPRIG <> 'D')  AND (" + pCodAzienda + "CONTI.ANFLESFE = 0) AND (" + pCodAzienda + "TIP_DOC.TDFLFATE = 1) ";
+                    mSQLQuery = mSQLQuery + "WHERE (" + pCodAzienda + "DOC_MAST.MVCATDOC='FA' Or " + pCodAzienda + "DOC_MAST.MVCATDOC='NC')  AND (" + pCodAzienda + "DOC_MAST.MVFLVEAC='V') AND (" + pCodAzienda + "DOC_MAST.MVTIPCON='C')  AND (" + pCodAzienda + "DOC_DETT.MVTIPRIG <> 'D')  AND (" + pCodAzienda + "CONTI.ANFLESFE = 0) AND (" + pCodAzienda + "TIP_DOC.TDFLFATE = 1) ";
 
                     // Restricts the result to documents whose e-invoice state is 2.
                     mSQLQuery = mSQLQuery + " AND (" + pCodAzienda + "DOC_MAST.MVSTATFE = 2) ";

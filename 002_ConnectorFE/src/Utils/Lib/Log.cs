@@ -92,7 +92,7 @@ namespace ConnectorFE.Utils.Lib
         /// <param name="extLOG">enable extended log</param>
         public static void Write(string message, bool extLOG)
         {
-            Write(new Exception(message), extLOG, false, "", "");
+            Write(new Exception(message), extLOG, false, message, "");
         }
 
         /// <summary>

@@ -212,7 +212,7 @@ namespace MailSender
                 OleDbDataReader cReader = cCmd.ExecuteReader();
                 // An empty table returns false with an empty list, and the connection is left
                 // open.
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 while (cReader.Read())
                 {
@@ -258,7 +258,7 @@ namespace MailSender
             {
                 SqlDataReader cReader = cCmd.ExecuteReader();
                 // An empty table returns false with an empty list, without closing the connection.
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 while (cReader.Read())
                 {
@@ -303,7 +303,7 @@ namespace MailSender
             try
             {
                 OleDbDataReader cReader = cCmd.ExecuteReader();
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 // If several rows match, each overwrites the previous one and the last row read is
                 // returned.
@@ -344,7 +344,7 @@ namespace MailSender
             try
             {
                 SqlDataReader cReader = cCmd.ExecuteReader();
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 while (cReader.Read())
                 {
@@ -386,7 +386,7 @@ namespace MailSender
             try
             {
                 OleDbDataReader cReader = cCmd.ExecuteReader();
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 // With duplicate names the last row read wins, so the returned id belongs to that
                 // row.
@@ -429,7 +429,7 @@ namespace MailSender
             try
             {
                 SqlDataReader cReader = cCmd.ExecuteReader();
-                if (!cReader.HasRows) return false;
+                if (!cReader.HasRows) { cReader.Dispose(); return false; }
 
                 while (cReader.Read())
                 {

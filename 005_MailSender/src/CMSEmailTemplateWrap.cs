@@ -37,12 +37,14 @@ namespace MailSender
             if (csSplitArr.Count() > 1)
             {
                 string csColori = csSplitArr[1];
-                // The color part must have at least four ';'-separated fields; fewer throws
-                // IndexOutOfRangeException.
+                // The color part holds ';'-separated fields; a color whose field is missing
+                // stays empty.
                 string[] csSplitColori = csColori.Split(';');
 
-                m_csBackGroundColor = csSplitColori[1];
-                m_csForeGroundColor = csSplitColori[3];
+                if (csSplitColori.Length > 1)
+                    m_csBackGroundColor = csSplitColori[1];
+                if (csSplitColori.Length > 3)
+                    m_csForeGroundColor = csSplitColori[3];
             }
 
 

@@ -174,6 +174,7 @@ namespace MailSender
                     cRead = cComm.ExecuteReader();
                     if (!cRead.HasRows)
                     {
+                        cRead.Close();
                         return false;
                     }
 
@@ -184,6 +185,7 @@ namespace MailSender
                         ++nCount;
                         achkNetworkUp = CMSUtils.ValidateBool(cRead[COMUNI_INTERNET]);
                     }
+                    cRead.Close();
 
                     if (nCount != 1)
                     {
@@ -229,6 +231,8 @@ namespace MailSender
                         ++nCount;
                         achkNetworkUp = CMSUtils.ValidateBool(cReadSQL[COMUNI_INTERNET]);
                     }
+                    cReadSQL.Dispose();
+                    cCommSQL.Dispose();
 
                     if (nCount != 1)
                     {
@@ -443,7 +447,10 @@ namespace MailSender
                 OleDbDataReader cRead = cComm.ExecuteReader();
 
                 if (!cRead.HasRows)
+                {
+                    cRead.Close();
                     return false;
+                }
 
                 while (cRead.Read())
                 {
@@ -459,6 +466,7 @@ namespace MailSender
                     cListDest.Add(cRecord);
                 }
 
+                cRead.Close();
                 bRet = true;
             }
             catch (Exception ex)
@@ -637,7 +645,10 @@ namespace MailSender
                 OleDbDataReader cRead = cComm.ExecuteReader();
 
                 if (!cRead.HasRows)
+                {
+                    cRead.Close();
                     return false;
+                }
 
                 while (cRead.Read())
                 {
@@ -657,6 +668,7 @@ namespace MailSender
                     }
                 }
 
+                cRead.Close();
                 bRet = true;
             }
             catch (Exception ex)

@@ -153,6 +153,11 @@ namespace MailSender
                 PTLogSupp.WriteLogException(ex);
                 return false;
             }
+            catch (ArgumentException ex)
+            {
+                PTLogSupp.WriteLogException(ex);
+                return false;
+            }
         }
 
 

@@ -171,6 +171,7 @@ namespace MailSender.Tests
                          new[] { "#FFFFFFE0", "#000080", "White", "" }.Select(CMSUtils.ConvertToColor));
             Assert.True(CMSUtils.IsValidEmail("a.b@example.com"));
             Assert.False(CMSUtils.IsValidEmail("a.b@"));
+            Assert.False(CMSUtils.IsValidEmail(""));
             // a colour part without the foreground field still loads, with the background only
             var cWrap = new CMSEmailTemplateWrap(new CMSEmailTemplate { CsTemplData = "<p/>|background;#FFFFFFFF" });
             Assert.Equal("#FFFFFFFF", cWrap.CsBackGroundColor);

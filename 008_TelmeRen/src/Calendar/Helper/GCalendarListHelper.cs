@@ -72,11 +72,25 @@ namespace TelmeRen.Calendar.Helper
         public bool DeleteEvent(String id)
         {
             try {
-                // This runs the existence check first. If the check hits a network error, it
-                // reports the event as absent.
-                EventInfo eventInfo = CheckExistence(id);
-
+                // This runs the existence check first. Only a not-found answer reports the event
+                // as absent; any other error reaches the catch blocks below.
                 var service = Auth.GoogleService();
+
+                EventInfo eventInfo = default(EventInfo);
+                try
+                {
+                    var existing = service.Events.Get("primary", id).Execute();
+                    eventInfo.Exist = true;
+                    eventInfo.Deleted = existing.Status == "cancelled";
+                }
+                catch (Google.GoogleApiException gex)
+                {
+                    if (gex.HttpStatusCode != System.Net.HttpStatusCode.NotFound
+                        && gex.HttpStatusCode != System.Net.HttpStatusCode.Gone)
+                    {
+                        throw;
+                    }
+                }
 
                 // Only an existing event that is not already cancelled is deleted. A missing or
                 // cancelled event is logged and the method still returns true.

@@ -183,6 +183,7 @@ namespace TelmeRen
                 else
                 {
                     Log.Write("Non è stato possibile avviare la sincronizzazione.", true);
+                    throw new InvalidOperationException("Non è stato possibile avviare la sincronizzazione.");
                 }
             }
             else
@@ -212,6 +213,13 @@ namespace TelmeRen
                 iconTray.DisplayBalloon(message, null);
                 NextScheduling(_exit, _skip);
                 _skip = false;
+            }
+            else if (e.Error != null)
+            {
+                message = "Sincronizzazione non riuscita.";
+                Log.Write(e.Error, false);
+                iconTray.DisplayBalloon(message, null);
+                NextScheduling(false, true);
             }
             else
             {
@@ -484,7 +492,7 @@ namespace TelmeRen
                     // retrigger itself every second.
                     parsedData["AZIONE"]["FORCE"] = "F";
                     parser.WriteFile(ParSyncroConfig.ParPath, parsedData);
-                    worker.RunWorkerAsync();
+                    Application.Current.Dispatcher.Invoke(new Action(() => worker.RunWorkerAsync()));
                     
                 }
             }

@@ -96,10 +96,6 @@ namespace PRIMOSync_WebCalendar.DBManager
                     {
                         _retList.Add("OK");
 
-                        // The body is read here and again below; both reads return the same
-                        // buffered text.
-                        var oDeserRes = JsonConvert.DeserializeObject(response.Content.ReadAsStringAsync().Result);
-
                         // headers is never filled in this method, so this branch always adds an
                         // empty string at index 1.
                         if (headers != null && headers.Any())

@@ -470,7 +470,7 @@ namespace PRIMOSync_WebCalendar.DBManager
 
                         // SqlClient binds by name, so here the parameter names must match the
                         // placeholders in the chosen query: @W_EVENTID or @EventID.
-                        _Pri_SQL.Parameters.Add("@WSDT", SqlDbType.Date).Value = pTempDateTime;
+                        _Pri_SQL.Parameters.Add("@WSDT", SqlDbType.DateTime).Value = pTempDateTime;
                         _Pri_SQL.Parameters.Add((pWebSerial > 0) ? "@W_EVENTID" : "@EventID", SqlDbType.BigInt).Value = (pWebSerial > 0) ? pWebSerial : pEventSerial;
 
                         _Pri_SQL.ExecuteNonQuery();
@@ -481,7 +481,7 @@ namespace PRIMOSync_WebCalendar.DBManager
                         _Pri_SQL.CommandText = _QueryUpdateDel;
                         _Pri_SQL.Parameters.Clear();
 
-                        _Pri_SQL.Parameters.Add("@WSDT", SqlDbType.Date).Value = pTempDateTime;
+                        _Pri_SQL.Parameters.Add("@WSDT", SqlDbType.DateTime).Value = pTempDateTime;
                         _Pri_SQL.Parameters.Add("@EventID", SqlDbType.BigInt).Value = pEventSerial;
 
                         _Pri_SQL.ExecuteNonQuery();
@@ -631,8 +631,8 @@ namespace PRIMOSync_WebCalendar.DBManager
             _Vendite.Clear();
 
             _Vendite.Columns.Add("DATE_BILL", typeof(System.String));
-            // The query's sum columns fill these by position when loaded, so their order must
-            // match the SELECT: date, billed, cashed.
+            // Load matches columns by name, so the query's DATAVALORE, T_FATTURATO and
+            // T_INCASSATO are added beside these three, and BillHistory_Procedure reads those.
             _Vendite.Columns.Add("BILLED", typeof(float));
             _Vendite.Columns.Add("CASHED", typeof(float));
 

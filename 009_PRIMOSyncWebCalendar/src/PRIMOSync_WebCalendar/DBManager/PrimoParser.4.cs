@@ -18,8 +18,8 @@ namespace PRIMOSync_WebCalendar.DBManager
         /// </summary>
         public DataTable Get_BillHistory_SQL(SqlConnection pConnessDB, byte pDaysNumb, string pDataQuery)
         {
-            // The column names and types here are the schema callers read. Load fills them from
-            // the reader's columns by name.
+            // Load matches columns by name, so the query's DATAVALORE, T_FATTURATO and
+            // T_INCASSATO, the names BillHistory_Procedure reads, are added beside these three.
             DataTable _dtBillHistory = new DataTable("BillHistory");
             _dtBillHistory.Clear();
             _dtBillHistory.Columns.Add("DATE_BILL", typeof(string));
@@ -42,9 +42,8 @@ namespace PRIMOSync_WebCalendar.DBManager
                 string
                     _sSQLTmp = "SELECT " +
                                     " TEMP_DB_TOTALI.DATAVALORE, " +
-                                    " SUM(TEMP_DB_TOTALI.FATTURATO) AS FATTURATO, " +
-                                    " SUM(TEMP_DB_TOTALI.INCASSATO) AS INCASSATO " +
-                                    " INTO tempRIEPILOGHI " +
+                                    " SUM(TEMP_DB_TOTALI.FATTURATO) AS T_FATTURATO, " +
+                                    " SUM(TEMP_DB_TOTALI.INCASSATO) AS T_INCASSATO " +
                                     " FROM " +
                                     " (SELECT MVDATDOC as DATAVALORE, " +
                                     " SUM([" + lastAzienda + "DOC_DETT].MVVALRNT) AS FATTURATO, " +
@@ -373,7 +372,7 @@ namespace PRIMOSync_WebCalendar.DBManager
                                     "" + lastAzienda + "TAB_PERME.TPMIN__A AS MIN1_A, 0 AS ORA2DA, 0 AS MIN2DA, 0 AS ORA2_A, 0 AS MIN2_A,  " +
                                     "0 AS FLRIPO, 1 AS PERMESSO FROM " + lastAzienda + "TAB_PERME  WHERE (" + lastAzienda + "TAB_PERME.TPCODOPE = " + pIDOperatore + ") AND " +
                                     " convert(datetime, " + lastAzienda + "TAB_PERME.TPDATPER) >= ' " + _dtastring + "'  " +
-                                    " ORDER BY " + lastAzienda + "TAB_VARTUR.VTDATVAR  ";
+                                    " ORDER BY DATVAR  ";
 
                 SqlCommand cmdSel = new SqlCommand();
                 SqlDataReader drdata = null;

@@ -20,7 +20,7 @@ namespace PRIMOGetWeb.Tests
             "INSERT INTO STARTOPERATORI (OPCODICE, OPDESCRI, OPPLANNI, OPCOLORE, UTDV, OPFLOBSO, OPFLESCL, OPSEQUEN, OPNOBOOK) VALUES (1, 'Anna', 'PL1', 255, '2026-12-01 09:00:00', 'NO', 'NO', 1, 1), (2, 'Luca', 'PL1', 65280, '2026-12-01 09:00:00', 'NO', 'NO', 2, 0);" +
             "INSERT INTO STARTOPER_TURN (OTCODOPE, OTCODTUR, OTORATUR, OTDAT_DA, OTDAT__A) VALUES (1, 'T1', 1, '2026-01-05 00:00:00', '2099-12-31 00:00:00');" +
             "INSERT INTO STARTTAB_TURNI_DETT (T2CODICE, T2ROWNUM, T2CODORA) VALUES ('T1', 1, 'O1'), ('T1', 2, 'O1');" +
-            "INSERT INTO STARTTAB_ORARI (TOCODICE, TOORA1DA, TOMIN1DA, TOORA1_A, TOMIN1_A, TOORA2DA, TOMIN2DA, TOORA2_A, TOMIN2_A, TOFLRIPO) VALUES ('O1', 540, 0, 780, 0, 840, 30, 1080, 0, 0);" +
+            "INSERT INTO STARTTAB_ORARI (TOCODICE, TOORA1DA, TOMIN1DA, TOORA1_A, TOMIN1_A, TOORA2DA, TOMIN2DA, TOORA2_A, TOMIN2_A, TOFLRIPO) VALUES ('O1', 540, 0, 780, 0, 840, 30, 1440, 0, 0);" +
             "INSERT INTO STARTTAB_RISOR_SE (RSCODICE, RSDESCRI, RSCOLORE, RSPLANNI, UTDV, RSFLOBSO, RSSEQUEN) VALUES (1, 'Cabina', 255, 'PL1', '2026-12-01 09:00:00', 'NO', 1);" +
             "INSERT INTO STARTTAB_GEN (TGCHIAVE, TGCODICE, TGDESCR, TGVALORE) VALUES ('CODIVA', '22', 'Iva 22', 22);" +
             "INSERT INTO STARTART_ICOL (ARCODICE, ARDESCRI, ARCODIVA, ARPREZZO, UTDV, ARFLPRZIVAT, ARDURMIN, ARDURPOS, ARFLOBSO, ARFLESCL, ARFL_WEB, ARSEQUEN, ARTIPART, ARFLCOST) VALUES ('T/1', 'Massaggio', '22', 50, '2026-12-01 09:00:00', 'N', 30, 5, 'NO', 'NO', 'SI', 1, 'SER', 'NO');" +
@@ -57,6 +57,8 @@ namespace PRIMOGetWeb.Tests
                 Assert.False((bool)st["operator/info/primo/1001/1001/PL1/1"]["info"]["AvailableForBooking"]);
                 Assert.True((bool)st["operator/info/primo/1001/1001/PL1/2"]["info"]["AvailableForBooking"]);
                 Assert.Equal("14:30", (string)st.SelectToken("['operator/worktime/primo/1001/1001/PL1/1'].worktime.normal.*.1.second.start_time"));
+                // a shift that ends at midnight (1440 minutes) is sent as 00:00
+                Assert.Equal("00:00", (string)st.SelectToken("['operator/worktime/primo/1001/1001/PL1/1'].worktime.normal.*.1.second.end_time"));
                 Assert.Equal("Cabina", (string)st["section/resources/primo/1001/1001/PL1/1"]["info"]["description"]);
                 var treat = st["division/treatments/primo/1001/1001/T/1"]["info"];
                 Assert.Equal(61.0, (double)treat["price"]);

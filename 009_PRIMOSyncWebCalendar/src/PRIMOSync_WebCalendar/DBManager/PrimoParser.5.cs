@@ -258,9 +258,9 @@ namespace PRIMOSync_WebCalendar.DBManager
             // top. For example, pOra 540 and pMinuti 30 give "9:30", which is then reformatted to
             // "09:30".
             int hrs = pOra / 60;
-            hrs = hrs == 1 ? 0 : hrs;
+            hrs = hrs == 24 ? 0 : hrs;
 
-            SHrs = hrs == 1 ? "00" : Convert.ToString(pOra / 60);
+            SHrs = Convert.ToString(hrs);
             SHrs += ":" + (pMinuti == 0 ? "00" : Convert.ToString(pMinuti));
             // The string is parsed back into a DateTime with the current culture, so only valid
             // clock times pass. A value such as 1500 minutes gives "25:00", which throws
@@ -952,7 +952,7 @@ namespace PRIMOSync_WebCalendar.DBManager
                             {
                                 if (!firstForm)
                                 {
-                                    sb.Append(sep).AppendLine()
+                                    sb.Append(sb.Length > 1 ? sep : "").AppendLine()
                                         .Append(@"""").Append(columns[i].ColumnName).Append(@""":")
                                         .Append(@"[")
                                         .Append(JSONValueFromDataRowObject(row[i].ToString().Trim(), columns[i].DataType));
@@ -1035,6 +1035,8 @@ namespace PRIMOSync_WebCalendar.DBManager
                 }
             }
 
+            if (firstForm && !secondForm) { sb.Append(@"]"); secondForm = true; }
+
             // Extra entries are appended as raw text, so each one must already be a complete
             // "name":value pair.
             if (!pIsStats && pOtherInfo != null && pOtherInfo.Count > 0)
@@ -1062,13 +1064,16 @@ namespace PRIMOSync_WebCalendar.DBManager
             if (DataType == typeof(bool)) { return (bool)value ? "true" : "false"; }
 
             // Backslashes are escaped first, so the backslashes added for line breaks and quotes
-            // are not doubled. Only the \r\n pair is turned into \n, and other control characters
-            // pass through unchanged.
+            // are not doubled. The \r\n pair is turned into \n, and bare carriage returns, line
+            // feeds and tabs are escaped as well.
             return "\"" + value.ToString().Trim()
                                           .Replace(@"\", @"\\")
                                           .Replace("\r\n"
                                                     , "\\n"
                                                     )
+                                          .Replace("\r", "\\r")
+                                          .Replace("\n", "\\n")
+                                          .Replace("\t", "\\t")
                                           .Replace("\"", "\\\"") + "\"";
         }
         #endregion    

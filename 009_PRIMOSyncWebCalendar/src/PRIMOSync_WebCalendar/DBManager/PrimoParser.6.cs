@@ -165,10 +165,9 @@ namespace PRIMOSync_WebCalendar.DBManager
                         regId = row["RegistrationId"].ToString();
                         #endregion
 
-                        // GetIsNewContact returns null when its query fails. Count is evaluated
-                        // first, so a null here throws NullReferenceException, and the outer catch
-                        // ends the whole import.
-                        if (retList.Count == 0 || retList == null)
+                        // GetIsNewContact returns null when its query fails. Null is tested
+                        // first, and such a row is handled as a new contact.
+                        if (retList == null || retList.Count == 0)
                         {
                             // Taking the next number also writes it back to STARTINDICI. A number
                             // is consumed even if the insert below then fails.
@@ -551,7 +550,7 @@ namespace PRIMOSync_WebCalendar.DBManager
                 // order is by string, so codes compare correctly only while they share the same
                 // zero-padded length.
                 string query = "SELECT TOP 1 ANCODICE, AN__NOTE from STARTCONTI ";
-                query = query + " WHERE (AN_EMAIL like @AN_EMAIL) ";
+                query = query + (pEmail.Length > 0 ? " WHERE (AN_EMAIL like @AN_EMAIL) " : " WHERE (1 = 0) ");
 
                 // The phone clauses are added only for numbers longer than 6 characters, so short
                 // numbers search by email alone.
@@ -571,7 +570,7 @@ namespace PRIMOSync_WebCalendar.DBManager
 
                 cmdSelect.Parameters.Clear();
                 // LIKE with % on both sides matches the value anywhere in the column. An empty
-                // email gives "%%", which matches every record whose AN_EMAIL is not NULL.
+                // email leaves the email clause out of the query, so it matches no record.
                 cmdSelect.Parameters.AddWithValue("@AN_EMAIL", "%" + pEmail + "%");
 
                 // Phone parameters are added for any non-empty number. When the phone clauses were

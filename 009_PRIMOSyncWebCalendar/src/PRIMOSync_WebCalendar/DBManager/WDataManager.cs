@@ -432,10 +432,10 @@ namespace PRIMOSync_WebCalendar.DBManager
                         if (mTypeDB == "0")
                         {
                             Query = Query + " WHERE (" + pCodAzienda + "CAL_EVENT_DETT.EVTIPART='SER' ) AND " 
-                                + " (" + pCodAzienda + "CAL_EVENTI.StartDateTime >=#" + DataValore + "#" 
+                                + " ((" + pCodAzienda + "CAL_EVENTI.StartDateTime >=#" + DataValore + "#" 
                                 + " AND " + pCodAzienda + "CAL_EVENTI.WSDT Is Null) " 
                                 + " OR (" + pCodAzienda + "CAL_EVENTI.Modified > " + pCodAzienda + "CAL_EVENTI.WSDT) "
-                                + " AND (DateValue([" + pCodAzienda + "CAL_EVENTI].[StartDateTime])>=#" + DataValore + "#) ";
+                                + " AND (DateValue([" + pCodAzienda + "CAL_EVENTI].[StartDateTime])>=#" + DataValore + "#)) ";
                             Query = Query + "  order by " + pCodAzienda + "CAL_EVENTI.EventID, " + pCodAzienda + "CAL_EVENT_DETT.EVROWORD ";
                         }
                         else

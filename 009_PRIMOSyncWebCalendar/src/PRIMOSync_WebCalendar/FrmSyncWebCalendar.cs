@@ -590,6 +590,8 @@ namespace PRIMOSync_WebCalendar
 
         private void picSaveSettings_Click(object sender, EventArgs e)
         {
+            if (!int.TryParse(txtTimerAnag.Text, out int _newTimerAnag) || !int.TryParse(txtTimerEvents.Text, out int _newTimerEvents)) return;
+
             panelSettings.Visible = false;
 
             // Creo l'istanza della classe IniFileParser
@@ -605,8 +607,8 @@ namespace PRIMOSync_WebCalendar
             // Salvo i dati nel file
             parserDate.WriteFile(ParSyncroConfig.ParPath, parsedDataD);
 
-            _TimerSyncroEvents = Convert.ToInt32(txtTimerEvents.Text);
-            _TimerSyncroAnag = Convert.ToInt32(txtTimerAnag.Text);
+            _TimerSyncroEvents = _newTimerEvents;
+            _TimerSyncroAnag = _newTimerAnag;
         }
 
         public void OnlyNumWithSinglePoint(object sender, KeyPressEventArgs e)

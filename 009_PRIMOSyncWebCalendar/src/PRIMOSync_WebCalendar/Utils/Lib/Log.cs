@@ -181,7 +181,7 @@ namespace PRIMOSync_WebCalendar.Utils.Lib
             messaggio.Ora = DateTime.Now.ToString();
             messaggio.Messaggio = message;
 
-            Write(new Exception(message), extLOG, false, "", "");
+            Write(new Exception(message), extLOG, false, message, "");
         }
 
         /// <summary>

@@ -194,7 +194,7 @@ namespace BralaVel.Class
                 else
                     nMinuti = Convert.ToInt16(m_csOra.Substring(2, 2));
             if (m_csOra.Length > 5)
-                nSecondi = Convert.ToInt16(m_csOra.Substring(5, 2));
+                nSecondi = Convert.ToInt16(m_csOra.Substring(nDimOra - 2, 2));
 
             // An impossible value, such as month 13 or hour 24, throws ArgumentOutOfRangeException
             // here.

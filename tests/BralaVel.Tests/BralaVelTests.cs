@@ -58,6 +58,8 @@ namespace BralaVel.Tests
                 Assert.Equal(eStato.SUCCESS, App.g_cDbMngr.ImportEmail(out cEmailNotDeleted, out cEmailNotInserted));
                 cRow = cEnv.Local("SELECT tblEmail_csTo, tblEmail_csOggetto, tblEmail_bInviato, tblEmail_csNomeCampagna FROM tblEmail").Single();
                 Assert.Equal(new object[] { "mario@example.com", "Novità", 0L, "Estate" }, cRow);
+                // the message date is the compact day of the import, ddMMyyyy under the it-IT culture
+                Assert.Equal(DateTime.Today.ToString("ddMMyyyy"), cEnv.Local("SELECT tblEmail_csData FROM tblEmail").Single()[0]);
                 Assert.Equal(new DateTime(2026, 12, 15, 14, 30, 5), new CPTEmail { CsData = "15122026", CsOra = "143005" }.GetData());
                 Assert.Empty(cEnv.Primo("SELECT * FROM EMAIL_CODA"));
                 // Nothing left: the next tick finds empty queues.

@@ -123,7 +123,12 @@ namespace BralaVel.DbMngr
             {
                 
                 OleDbDataReader cDataReader = cSelectCom.ExecuteReader();
-                if (!cDataReader.HasRows) return eStato.EMPTY_ROWS;
+                if (!cDataReader.HasRows)
+                {
+                    cDataReader.Close();
+                    cSelectCom.Dispose();
+                    return eStato.EMPTY_ROWS;
+                }
 
                 int nCountRow = 0;
                 cTblCom = new CPTTblComUnica();
@@ -143,6 +148,8 @@ namespace BralaVel.DbMngr
                     cTblCom.NStartTab = ValidateInt(cDataReader[COMUNI_TABINI]);
                     cTblCom.BCuintern = ValidateBool(cDataReader[COMUNI_INTERNET]);
                 }
+                cDataReader.Close();
+                cSelectCom.Dispose();
 
                 if (nCountRow != 1)
                     cStatoRes = eStato.INVALID_COUNT;
@@ -896,7 +903,12 @@ namespace BralaVel.DbMngr
                     OleDbDataReader cDataReader = cSelectCom.ExecuteReader();
 
                     // An empty queue ends the call with EMPTY_ROWS rather than SUCCESS.
-                    if (!cDataReader.HasRows) return eStato.EMPTY_ROWS;
+                    if (!cDataReader.HasRows)
+                    {
+                        cDataReader.Close();
+                        cSelectCom.Dispose();
+                        return eStato.EMPTY_ROWS;
+                    }
 
                     while (cDataReader.Read())
                     {
@@ -921,7 +933,7 @@ namespace BralaVel.DbMngr
                         // separator stays.
                         time = DateTime.Now;
                         time = time.Date;
-                        string cCsMsgDate = time.ToString().Replace("/", "");
+                        string cCsMsgDate = time.ToShortDateString().Replace("/", "");
                         time = DateTime.Now;
                         string cCsMsgTime = time.ToShortTimeString().Replace(":", "");
 
@@ -937,6 +949,8 @@ namespace BralaVel.DbMngr
                         else
                             cListSmsFailedInsert.Add(cCsIdEmail);
                     }
+                    cDataReader.Close();
+                    cSelectCom.Dispose();
                 }
                 else
                 {
@@ -975,7 +989,7 @@ namespace BralaVel.DbMngr
                         // This uses the same clock-based date and time as the Access branch.
                         time = DateTime.Now;
                         time = time.Date;
-                        string cCsMsgDate = time.ToString().Replace("/", "");
+                        string cCsMsgDate = time.ToShortDateString().Replace("/", "");
                         time = DateTime.Now;
                         string cCsMsgTime = time.ToShortTimeString().Replace(":", "");
 
@@ -1028,7 +1042,12 @@ namespace BralaVel.DbMngr
             {
                 OleDbDataReader cDataReader = cSelectAzienda.ExecuteReader();
 
-                if (!cDataReader.HasRows) return eStato.EMPTY_ROWS;
+                if (!cDataReader.HasRows)
+                {
+                    cDataReader.Close();
+                    cSelectAzienda.Dispose();
+                    return eStato.EMPTY_ROWS;
+                }
 
                 string csIdAz = String.Empty;
                 string csUsr = String.Empty;
@@ -1086,6 +1105,8 @@ namespace BralaVel.DbMngr
 
                     iCount++;
                 }
+                cDataReader.Close();
+                cSelectAzienda.Dispose();
                 // Zero rows cannot reach this point, so iCount is at least 1. Several rows are
                 // rejected even though their values were read.
                 if (iCount > 1)
@@ -1290,7 +1311,12 @@ namespace BralaVel.DbMngr
                 OleDbCommand cSelectCom = new OleDbCommand(csSql, CConn);
                 OleDbDataReader cDataReader = cSelectCom.ExecuteReader();
 
-                if (!cDataReader.HasRows) return eStato.EMPTY_ROWS;
+                if (!cDataReader.HasRows)
+                {
+                    cDataReader.Close();
+                    cSelectCom.Dispose();
+                    return eStato.EMPTY_ROWS;
+                }
 
                 // Starting from an empty string makes the first row run the check. If a row's
                 // company id is itself empty (NULL reads as empty), that row skips the check.
@@ -1326,11 +1352,17 @@ namespace BralaVel.DbMngr
                         {
                             cStatoRes = this.ImportAziendaFromPrimo(cCsIdAzienda);
                             if (cStatoRes != eStato.SUCCESS)
+                            {
+                                cDataReader.Close();
                                 return cStatoRes;
+                            }
                         }
 
                         if (cStatoRes != eStato.NO_ITEM_FOUND && cStatoRes != eStato.SUCCESS)
+                        {
+                            cDataReader.Close();
                             return cStatoRes;
+                        }
                     }
 
                     cCsIdSmsCoda = ValidateString(cDataReader[CODA_IDSMS]);
@@ -1361,6 +1393,8 @@ namespace BralaVel.DbMngr
                             cListSmsFailedDelete.Add(cCsIdSmsCoda);
                     }
                 }
+                cDataReader.Close();
+                cSelectCom.Dispose();
 
             }
             catch (Exception e)

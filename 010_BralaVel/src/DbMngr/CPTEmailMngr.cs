@@ -120,10 +120,8 @@ namespace BralaVel.DbMngr
                 if (String.IsNullOrEmpty(csOggetto)) return eStato.INVALID_PARAMETER;
                 Debug.Assert(String.IsNullOrEmpty(csBody) == false);
                 if (String.IsNullOrEmpty(csBody)) return eStato.INVALID_PARAMETER;
-                Debug.Assert(String.IsNullOrEmpty(csCCN) == false);
-                if (String.IsNullOrEmpty(csCCN)) return eStato.INVALID_PARAMETER;
-                Debug.Assert(String.IsNullOrEmpty(csTo) == false);
-                if (String.IsNullOrEmpty(csTo)) return eStato.INVALID_PARAMETER;
+                Debug.Assert(String.IsNullOrEmpty(csCCN) == false || String.IsNullOrEmpty(csTo) == false);
+                if ((String.IsNullOrEmpty(csCCN) && String.IsNullOrEmpty(csTo))) return eStato.INVALID_PARAMETER;
                 Debug.Assert(nId > 0);
                 if (nId <= 0) return eStato.INVALID_PARAMETER;
 

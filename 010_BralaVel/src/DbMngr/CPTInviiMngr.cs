@@ -284,8 +284,8 @@ namespace BralaVel.DbMngr
         }
 
         /// <summary>
-        /// Marks the object Inviato but clears only the scheduled send date and time in the row.
-        /// The stored state column is not touched.
+        /// Marks the object and the row Inviato and clears the scheduled send date and time in the
+        /// row.
         /// </summary>
         public static Status.eStato UpdateStatoAsInviatoRealmente(CPTInvii cInvio)
         {
@@ -311,6 +311,7 @@ namespace BralaVel.DbMngr
 
                 //chiamata query
                 string csQuery = "UPDATE " + TABLE_NAME + " SET "
+                + FLD_STATO + " = " + System.Convert.ToString(System.Convert.ToInt32(cInvio.EStatoInvio)) + ", "
                 + FLD_DATAINVIO + " = NULL, " + FLD_ORAINVIO + "="  + "NULL"
                 + " WHERE (" + FLD_ID + " = " + System.Convert.ToInt32(cInvio.NID) + ")";
 
@@ -485,6 +486,7 @@ namespace BralaVel.DbMngr
                 cInvio.CsDataInvio = CPTSuppDb.ValidateString(dRow[FLD_DATAINVIO]);
                 cInvio.CsOraInvioPrimo = CPTSuppDb.ValidateString(dRow[FLD_ORAINVIO]);
                 cInvio.CsTesto = CPTSuppDb.ValidateString(dRow[FLD_TESTOSMS]);
+                cInvio.EStatoInvio = (CPTInvii.eStato)CPTSuppDb.ValidateInt(dRow[FLD_STATO]);
                 cInvio.CsCampagna = CPTSuppDb.ValidateString(dRow[FLD_CAMPAGNA]);
                 cInvio.CsDataCreazione = CPTSuppDb.ValidateString(dRow[FLD_DATA_CREA]);
                 cInvio.CsOraCreazione = CPTSuppDb.ValidateString(dRow[FLD_ORA_CREA]);
@@ -1035,8 +1037,8 @@ namespace BralaVel.DbMngr
                     }
                 }
 
-                // The row's stored state stays InAttesa. Clearing the send date is what keeps it
-                // out of this selection next time.
+                // The row's stored state becomes Inviato, which keeps it out of this selection
+                // next time.
                 cDb.CloseDbConnection();
                 return Status.eStato.SUCCESS;
             }

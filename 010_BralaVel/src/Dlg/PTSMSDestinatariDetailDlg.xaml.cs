@@ -64,7 +64,17 @@ namespace BralaVel.Dlg
             string filename = @"DestinatariSms.pdf";
             // The name is relative, so the file lands in the process's current directory, and
             // FileMode.Create overwrites any earlier export.
-            PdfWriter pw = PdfWriter.GetInstance(document, new FileStream(filename, FileMode.Create));
+            FileStream fs;
+            try
+            {
+                fs = new FileStream(filename, FileMode.Create);
+            }
+            catch (IOException ex)
+            {
+                MessageBox.Show(ex.Message);
+                return;
+            }
+            PdfWriter pw = PdfWriter.GetInstance(document, fs);
             document.Open();
             PdfPTable table = new PdfPTable(3);
             table.TotalWidth = 450f;

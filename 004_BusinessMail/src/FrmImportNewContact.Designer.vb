@@ -164,7 +164,8 @@ Partial Class FrmImportNewContact
         Me.TxtPswConsoleLite.Name = "TxtPswConsoleLite"
         Me.TxtPswConsoleLite.Size = New System.Drawing.Size(297, 23)
         Me.TxtPswConsoleLite.TabIndex = 45
-        Me.TxtPswConsoleLite.Text = "<PASSWORD>"
+        Me.TxtPswConsoleLite.Text = ""
+        Me.TxtPswConsoleLite.UseSystemPasswordChar = True
         '
         'TxtUserConsoleLite
         '
@@ -172,7 +173,7 @@ Partial Class FrmImportNewContact
         Me.TxtUserConsoleLite.Name = "TxtUserConsoleLite"
         Me.TxtUserConsoleLite.Size = New System.Drawing.Size(309, 23)
         Me.TxtUserConsoleLite.TabIndex = 44
-        Me.TxtUserConsoleLite.Text = "user_01"
+        Me.TxtUserConsoleLite.Text = ""
         '
         'TxtUrlConsoleLite
         '

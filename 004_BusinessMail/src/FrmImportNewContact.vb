@@ -32,10 +32,10 @@ Public Class FrmImportNewContact
 
             Else
                 MessageBox.Show("Parametri di accesso NON configurati in ''DatiAzienda''!", "Configurazione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
             End If
 
-            ' This runs even when the credentials were empty, after the warning, so lists are
-            ' requested without a login.
+            ' This runs only after a login with both credentials filled.
             TxtIDAzienda.Text = clsData.accessMailUp(3).ToString.Trim
             LoadAllConsoleList(CmbConsoleLists)
 
@@ -115,7 +115,7 @@ Public Class FrmImportNewContact
     End Sub
 
     Private Sub CmbGroups_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbGroups.SelectedIndexChanged
-        TxtIDGroup.Text = CmbGroups.SelectedValue.ToString
+        TxtIDGroup.Text = Convert.ToString(CmbGroups.SelectedValue)
     End Sub
 
     Private Sub BtnRecipientsSelectGroups_Click(sender As Object, e As EventArgs) Handles BtnRecipientsSelectGroups.Click

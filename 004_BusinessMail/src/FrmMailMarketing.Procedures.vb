@@ -427,8 +427,8 @@ Partial Public Class FrmMailMarketing
         If mRowCheckBox IsNot Nothing Then
             ' The counter stays between 0 and TotalCheckBoxes. The header shows checked only when
             ' every row is counted as checked.
-            If CBool(mRowCheckBox.Value) AndAlso TotalCheckedBoxes < TotalCheckBoxes Then
-                TotalCheckedBoxes += 1
+            If CBool(mRowCheckBox.Value) Then
+                If TotalCheckedBoxes < TotalCheckBoxes Then TotalCheckedBoxes += 1
             ElseIf TotalCheckedBoxes > 0 Then
                 TotalCheckedBoxes -= 1
             End If
@@ -455,10 +455,10 @@ Partial Public Class FrmMailMarketing
     Private Sub DGVCustomer_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
         ' The grid is told apart by name: only the special filter grid has "Filtri" in its name.
         If CType(sender, DataGridView).Name.Contains("Filtri") = False Then
-            If Not isHeaderCheckBoxClicked Then
+            If Not isHeaderCheckBoxClicked AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then
                 'allora il mouse ha cliccato sulla cella della rowCheckBox
                 'aggiorno lo stato della check di intestazione in base se tutte le CHK figlie
-                RowCheckBoxClick(CType(DGVCustomer.Item(e.ColumnIndex, e.RowIndex), DataGridViewCheckBoxCell), "")
+                RowCheckBoxClick(TryCast(DGVCustomer.Item(e.ColumnIndex, e.RowIndex), DataGridViewCheckBoxCell), "")
 
             End If
         Else
@@ -531,6 +531,11 @@ Partial Public Class FrmMailMarketing
 
     Private Sub DeleteFreeMailInGrid(ByVal mGridFreeMail As DataGridView, ByVal mIndexRow As Integer)
         mGridFreeMail.Rows.RemoveAt(mIndexRow)
+        If indSelectRow = mIndexRow Then
+            indSelectRow = -1
+        ElseIf indSelectRow > mIndexRow Then
+            indSelectRow -= 1
+        End If
         mGridFreeMail.Refresh()
     End Sub
 

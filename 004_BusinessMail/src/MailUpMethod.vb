@@ -144,7 +144,7 @@ Public Class MailUpMethod
                 Dim ObjQues As New Dictionary(Of String, Object)
 
                 Url = mInstance.ConsoleEndpoint & "/Console/List/" & CStr(mIdList) & "/Group"
-                Js = "{""Deletable"":true,""Name"":""" & mGroupName & """,""Notes"":""" & mGroupName & """}"
+                Js = "{""Deletable"":true,""Name"":""" & JsonText(mGroupName) & """,""Notes"":""" & JsonText(mGroupName) & """}"
 
                 Ris = mInstance.CallMethod(Url, "POST", Js, mailup.ContentType.Json)
                 Dim ser = New JavaScriptSerializer().DeserializeObject(Ris)
@@ -219,10 +219,10 @@ Public Class MailUpMethod
                         For Each su1 As String In mSear
                             ' FirstName (field 1) is DescriName, or Name when DescriName is blank.
                             ' LastName (field 2) is Name and Company (field 3) is Azienda.
-                            mElenco += "{""Email"":""" & su1.Trim() & """,""Fields"":[{""Description"":""FirstName"",""Id"":1,""Value"":""" & If(m.DescriName.Trim.Length > 0, m.DescriName.Trim(), m.Name.Trim()) & """},{""Description"":""LastName"",""Id"":2,""Value"":""" & If(m.Name.Trim.Length > 0, m.Name.Trim(), "") & """},{""Description"":""Company"",""Id"":3,""Value"":""" & m.Azienda.Trim() & """}],""MobileNumber"":"""",""MobilePrefix"":"""",""Name"":""" & m.DescriName.Trim() & """},"
+                            mElenco += "{""Email"":""" & su1.Trim() & """,""Fields"":[{""Description"":""FirstName"",""Id"":1,""Value"":""" & JsonText(If(m.DescriName.Trim.Length > 0, m.DescriName.Trim(), m.Name.Trim())) & """},{""Description"":""LastName"",""Id"":2,""Value"":""" & JsonText(If(m.Name.Trim.Length > 0, m.Name.Trim(), "")) & """},{""Description"":""Company"",""Id"":3,""Value"":""" & JsonText(m.Azienda.Trim()) & """}],""MobileNumber"":"""",""MobilePrefix"":"""",""Name"":""" & JsonText(m.DescriName.Trim()) & """},"
                         Next
                     Else
-                        mElenco += "{""Email"":""" & m.EmailAddress.Trim() & """,""Fields"":[{""Description"":""FirstName"",""Id"":1,""Value"":""" & If(m.DescriName.Trim.Length > 0, m.DescriName.Trim(), m.Name.Trim()) & """},{""Description"":""LastName"",""Id"":2,""Value"":""" & If(m.Name.Trim.Length > 0, m.Name.Trim(), "") & """},{""Description"":""Company"",""Id"":3,""Value"":""" & m.Azienda.Trim() & """}],""MobileNumber"":"""",""MobilePrefix"":"""",""Name"":""" & m.DescriName.Trim() & """},"
+                        mElenco += "{""Email"":""" & m.EmailAddress.Trim() & """,""Fields"":[{""Description"":""FirstName"",""Id"":1,""Value"":""" & JsonText(If(m.DescriName.Trim.Length > 0, m.DescriName.Trim(), m.Name.Trim())) & """},{""Description"":""LastName"",""Id"":2,""Value"":""" & JsonText(If(m.Name.Trim.Length > 0, m.Name.Trim(), "")) & """},{""Description"":""Company"",""Id"":3,""Value"":""" & JsonText(m.Azienda.Trim()) & """}],""MobileNumber"":"""",""MobilePrefix"":"""",""Name"":""" & JsonText(m.DescriName.Trim()) & """},"
                     End If
                 Next
                 ' Drops the comma after the last entry. This relies on at least one entry having
@@ -452,5 +452,11 @@ Public Class MailUpMethod
             Conto += 1
         End While
     End Sub
+
+    Private Shared Function JsonText(ByVal s As String) As String
+        If s Is Nothing Then Return ""
+        Dim q As String = New JavaScriptSerializer().Serialize(s)
+        Return q.Substring(1, q.Length - 2)
+    End Function
 
 End Class

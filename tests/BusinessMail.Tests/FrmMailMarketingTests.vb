@@ -138,6 +138,8 @@ Public Class FrmMailMarketingTests
         Using root As New MailRoot()
             Dim client = root.Client()
             Dim oldGroup = MailUpMethod.CreateNewGroup(client, 1, "PRIMO Marketing")
+            ' a name in quotes goes into the recipients' JSON as text
+            root.Exec("UPDATE STARTCONTI SET ANDESCRI = 'Alfa ""Studio"" Srl' WHERE ANCODICE = '1'")
             Dim form = root.Open()
             PreviewAndFill(root, "Chiusura", "Lo studio resta chiuso il 24.")
             form.DGVCustomer.Rows(1).Cells("ANSELECT").Value = False

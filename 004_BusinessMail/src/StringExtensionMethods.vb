@@ -31,6 +31,7 @@ Public Class StringExtensionMethods
         currentindex = myStartFrom
         ' Matching starts searchString.Length past startFrom, so a match at startFrom itself is
         ' skipped. Returns -1 if none is found.
+        If currentindex + Ind > source.Length Then Return -1
         myStartFrom = source.IndexOf(searchString, currentindex + Ind)
         Return myStartFrom
     End Function

@@ -42,6 +42,7 @@ Public Class StringExtensionMethods
         Dim index As Integer = startFrom
         ' The search starts searchString.Length characters after startFrom. It returns -1 when
         ' nothing is found.
+        If index + length > source.Length Then Return -1
         index = source.IndexOf(searchString, index + length)
         myIndex = index
         Return myIndex

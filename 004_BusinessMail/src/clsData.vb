@@ -84,10 +84,10 @@ Public Class clsData
             ' read the result in groups of four, and no matching company gives an empty list.
             If DatRead.HasRows Then
                 While DatRead.Read()
-                    mListRet.Add(IIf(DatRead.IsDBNull(0), "", DatRead.GetString(0)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(1), "", DatRead.GetString(1)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(2), "", DatRead.GetString(2)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(3), "", DatRead.GetString(3)))
+                    mListRet.Add(If(DatRead.IsDBNull(0), "", DatRead.GetString(0)))
+                    mListRet.Add(If(DatRead.IsDBNull(1), "", DatRead.GetString(1)))
+                    mListRet.Add(If(DatRead.IsDBNull(2), "", DatRead.GetString(2)))
+                    mListRet.Add(If(DatRead.IsDBNull(3), "", DatRead.GetString(3)))
 
                 End While
 
@@ -108,6 +108,8 @@ Public Class clsData
             Throw ex
         Catch ex As Exception
             Return Nothing
+        Finally
+            If mConnLocal IsNot Nothing Then mConnLocal.Close()
         End Try
 
     End Function
@@ -143,10 +145,10 @@ Public Class clsData
 
             If DatRead.HasRows Then
                 While DatRead.Read()
-                    mListRet.Add(IIf(DatRead.IsDBNull(0), "", DatRead.GetString(0)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(1), "", DatRead.GetString(1)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(2), "", DatRead.GetString(2)))
-                    mListRet.Add(IIf(DatRead.IsDBNull(3), "", DatRead.GetString(3)))
+                    mListRet.Add(If(DatRead.IsDBNull(0), "", DatRead.GetString(0)))
+                    mListRet.Add(If(DatRead.IsDBNull(1), "", DatRead.GetString(1)))
+                    mListRet.Add(If(DatRead.IsDBNull(2), "", DatRead.GetString(2)))
+                    mListRet.Add(If(DatRead.IsDBNull(3), "", DatRead.GetString(3)))
 
                 End While
 
@@ -165,6 +167,8 @@ Public Class clsData
             Throw ex
         Catch ex As Exception
             Return Nothing
+        Finally
+            If mConnLocalSql IsNot Nothing Then mConnLocalSql.Close()
         End Try
 
     End Function
@@ -244,7 +248,7 @@ Public Class clsData
         Dim mFrasePerDataView As String = ""
 
         ' Reads the stored SQL text of the filter whose code is mCodFilter.
-        Dim m_SelStr As String = "Select FLFRASQL FROM " & mTabFilter & "  WHERE FLCODICE = ?"
+        Dim m_SelStr As String = "Select FLFRASQL FROM [" & Replace(mTabFilter, "]", "]]") & "]  WHERE FLCODICE = ?"
 
         If mConnLocal.State = ConnectionState.Closed Then
             mConnLocal.Open()
@@ -336,7 +340,7 @@ Public Class clsData
 
         Dim mFrasePerDataView As String = ""
 
-        Dim m_SelStr As String = "Select FLFRASQL FROM " & mTabFilter & "  WHERE FLCODICE = @CodFilter"
+        Dim m_SelStr As String = "Select FLFRASQL FROM [" & Replace(mTabFilter, "]", "]]") & "]  WHERE FLCODICE = @CodFilter"
 
         If mConnLocalSql.State = ConnectionState.Closed Then
             mConnLocalSql.Open()

@@ -44,10 +44,10 @@ Public Class clsFileIni
                             obj_cls_GruppoIni = New clsGruppoIni(line)
                             Me.Add(obj_cls_GruppoIni)
                         Else
-                            ' Only the text between the first and second '=' becomes the value, so
-                            ' "a=b=c" gives value "b". A line without '=', or a key before any
+                            ' All the text after the first '=' becomes the value, so
+                            ' "a=b=c" gives value "b=c". A line without '=', or a key before any
                             ' section, throws. The exception is swallowed and loading stops there.
-                            Dim occorrenze() As String = line.Split("="c)
+                            Dim occorrenze() As String = line.Split(New Char() {"="c}, 2)
                             nomeChiave = occorrenze(0)
                             valoreChiave = occorrenze(1)
                             obj_cls_GruppoIni.Add(New clsChiaveIni(nomeChiave, valoreChiave))

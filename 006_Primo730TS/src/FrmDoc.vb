@@ -33,10 +33,9 @@ Public Class FrmDoc
         loginTS.FormattaGriglia(DGVDocument, lastAzienda, HeaderCheckBox, "", DTPFromDate.Value, DTPToDate.Value, TxtAZCODFISAZI.Text.Trim, RBDaEsportare.Checked, RBEsportati.Checked)
 
         HeaderCheckBox.CheckState = CheckState.Checked
-        ' After a new extraction both counters restart at zero, unlike at load time where they
-        ' start at the row count.
-        TotalCheckBoxes = 0
-        TotalCheckedBoxes = 0
+        ' After a new extraction both counters restart at the row count, as at load time.
+        TotalCheckBoxes = DGVDocument.RowCount
+        TotalCheckedBoxes = DGVDocument.RowCount
         contaNONSelezionati = CheckBoxCount(DGVDocument, 0, False)
 
         LblSelect.Text = "Selezionati: " & CheckBoxCount(DGVDocument, 0, True) & " - NON selezionati: " & contaNONSelezionati
@@ -360,8 +359,8 @@ Public Class FrmDoc
 
             ' The counter stays between 0 and TotalCheckBoxes. The header is checked only when
             ' every row counted is checked.
-            If (CBool(mRowCheckBox.Value) AndAlso TotalCheckedBoxes < TotalCheckBoxes) Then
-                TotalCheckedBoxes += 1
+            If CBool(mRowCheckBox.Value) Then
+                If TotalCheckedBoxes < TotalCheckBoxes Then TotalCheckedBoxes += 1
             ElseIf (TotalCheckedBoxes > 0) Then
                 TotalCheckedBoxes -= 1
             End If

@@ -65,9 +65,11 @@ Public Class ValidatoreXML
         'when passed to xmlSchemaSet.ReadXmlSchema 
         Dim fs As New FileStream(filename, FileMode.Open)
         Dim xmlReader As New XmlTextReader(fs)
-        xmlSchemaSet.ReadXmlSchema(xmlReader)
-
-        xmlReader.Close()
+        Try
+            xmlSchemaSet.ReadXmlSchema(xmlReader)
+        Finally
+            xmlReader.Close()
+        End Try
 
     End Sub
 

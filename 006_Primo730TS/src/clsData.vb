@@ -668,7 +668,7 @@ Public Class clsData
                                                     Select theRow
 
 
-        Dim sum As Double = vr.Sum(Function(row) CInt(row.Cells("MVVALRIG").Value))
+        Dim sum As Double = vr.Sum(Function(row) CDbl(row.Cells("MVVALRIG").Value))
 
 
         Return sum
@@ -709,6 +709,7 @@ Public Class clsData
         Finally
             mOleCmd.Dispose()
             mOleCmd = Nothing
+            mConnLocal.Close()
         End Try
     End Function
 

@@ -94,7 +94,7 @@ Public Class ClassCrypto
             'Encode the decrypted string  from CypherStream object and  return it
 
         Catch ex As Exception
-            Return ex.Message
+            Return String.Empty
         End Try
     End Function
 
@@ -106,8 +106,9 @@ Public Class ClassCrypto
     ''' therefore a web request is used to check validity of a URL</remarks>
     Public Shared Sub IsURLValid(ByVal mLinkText As String)
         'Initialize WebRequest object
-        Dim myRequest As WebRequest = WebRequest.Create(New Uri(mLinkText))
+        Dim myRequest As WebRequest = Nothing
         Try
+            myRequest = WebRequest.Create(New Uri(mLinkText))
             'Check for HTTP Response back from the server
             myRequest.GetResponse().Close()
             myRequest = Nothing
@@ -146,10 +147,11 @@ Public Class ClassCrypto
         Dim URLcheck As Boolean = False
 
         'Initialize WebRequest object
-        Dim myRequest As WebRequest = WebRequest.Create(New Uri(mHostAddress))
+        Dim myRequest As WebRequest = Nothing
         Try
+            myRequest = WebRequest.Create(New Uri(mHostAddress))
             Dim myResponse As WebResponse = myRequest.GetResponse()
-            If myResponse.ResponseUri.AbsoluteUri.ToString() = mHostAddress Then
+            If myResponse.ResponseUri.Scheme = myRequest.RequestUri.Scheme OrElse myResponse.ResponseUri.Scheme = Uri.UriSchemeHttps Then
                 URLcheck = True
             End If
             'Check for HTTP Response back from the server
@@ -169,7 +171,7 @@ Public Class ClassCrypto
             Dim request As FtpWebRequest = CType(WebRequest.Create(mUrl), FtpWebRequest)
             request.Method = WebRequestMethods.Ftp.ListDirectory
             request.Credentials = New NetworkCredential(mUser, mPsw)
-            request.GetResponse()
+            request.GetResponse().Close()
         Catch ex As WebException
             Return False
         End Try
@@ -188,9 +190,11 @@ Public Class ClassCrypto
 
         Try
             mResponse = CType(mRequest.GetResponse, System.Net.FtpWebResponse)
+            mResponse.Close()
             Return True
         Catch ex As System.Net.WebException
-            If ex.Status = WebExceptionStatus.ProtocolError Then
+            Dim ftpResp As FtpWebResponse = TryCast(ex.Response, FtpWebResponse)
+            If ex.Status = WebExceptionStatus.ProtocolError AndAlso ftpResp IsNot Nothing AndAlso ftpResp.StatusCode <> FtpStatusCode.NotLoggedIn Then
                 Return True
             Else
                 Return False

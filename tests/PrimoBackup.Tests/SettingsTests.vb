@@ -38,6 +38,17 @@ Public Class SettingsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Host_check_accepts_the_ftp_site_only_with_its_login()
+        Using p As New PrimoRoot()
+            ' a folder of the site: mono, as .NET, refuses the date request on an address ending in "/"
+            Dim site = p.StartFtp() & "Backup"
+            Directory.CreateDirectory(Path.Combine(p.FtpDir, "Backup"))
+            Assert.True(ClassCrypto.CheckFTPConnection(site, "primo", "primo"))
+            Assert.False(ClassCrypto.CheckFTPConnection(site, "primo", "sbagliata"))
+        End Using
+    End Sub
+
     <Theory>
     <InlineData("7", "1", False)>
     <InlineData("a", "1", True)>

@@ -45,7 +45,7 @@ Public Class FrmParametri
         Dim CurrencyDays As String = ""
 
         ' Any failure, such as a missing group or key, stops loading at that point. Controls
-        ' already filled keep their values and the rest keep designer defaults, with no message.
+        ' already filled keep their values and the rest keep designer defaults, and a message is shown.
         Try
             If System.IO.File.Exists(mFileParGen) Then
                 INI = New clsFileIni(mFileParGen)
@@ -132,9 +132,9 @@ Public Class FrmParametri
                 End If
             End If
         Catch ex As System.NullReferenceException
-
+            MessageBox.Show("Errore: " & ex.Message, "LoadParam", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Catch ex As Exception
-
+            MessageBox.Show("Errore: " & ex.Message, "LoadParam", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -165,8 +165,8 @@ Public Class FrmParametri
                 INI = New clsFileIni(mFileParGen)
                 INI.Carica()
 
-                If Not mHost.StartsWith("ftp://") Then mHost = "ftp://" & mHost
-                If Not mHost(mHost.Length - 1) = "/" Then mHost = mHost & "/"
+                If mHost.Length > 0 AndAlso Not mHost.StartsWith("ftp://") Then mHost = "ftp://" & mHost
+                If mHost.Length > 0 AndAlso Not mHost(mHost.Length - 1) = "/" Then mHost = mHost & "/"
 
                 INI.GetGruppoByName("[PATH]").GetChiaveByNome("SYNCROFTP").Valore = If(mHost.Trim.Length > 0, mHost.Trim, "")
 

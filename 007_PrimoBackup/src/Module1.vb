@@ -42,7 +42,7 @@ Module Module1
     End Sub
 
     Public Function PrintCurrentLine(ByVal ex As Exception) As Integer
-        Dim st As New System.Diagnostics.StackTrace(ex)
+        Dim st As New System.Diagnostics.StackTrace(ex, True)
         Return st.GetFrame(st.FrameCount - 1).GetFileLineNumber
     End Function
 

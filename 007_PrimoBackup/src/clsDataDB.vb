@@ -116,7 +116,7 @@ Public Class clsDataDB
 
     Public Sub New(mServerRemoto As String, mDbnameRemoto As String, mPswRemoto As String, Optional mTCPPortRemoto As Long = 0)
 
-        GlobalStringaConnessioneRemota = "Data Source=" & mServerRemoto & ",1433;Network Library=DBMSSOCN;Initial Catalog=" & mDbnameRemoto &
+        GlobalStringaConnessioneRemota = "Data Source=" & mServerRemoto & "," & If(mTCPPortRemoto > 0, mTCPPortRemoto.ToString, "1433") & ";Network Library=DBMSSOCN;Initial Catalog=" & mDbnameRemoto &
                     ";User ID=saNS;Password=" & mPswRemoto & ";"
         ConnessioneDatabaseRemota = New System.Data.SqlClient.SqlConnection(GlobalStringaConnessioneRemota)
 
@@ -230,6 +230,7 @@ Public Class clsDataDB
     End Property
 
     Public Function CompattaDatabase(ByVal nomeCompletoFileCopia As String, ByVal pTipoDb As String) As Boolean
+        Dim compattato As Boolean = False
 
         Try
             Dim jetEngine As New JRO.JetEngine()
@@ -246,13 +247,14 @@ Public Class clsDataDB
                                     "Jet OLEDB:Engine Type=5;")
             End If
 
+            compattato = True
             Return True
 
         Catch ex As Exception
             Return False
         Finally
 
-            If File.Exists(nomeCompletoFileCopia) Then
+            If compattato AndAlso File.Exists(nomeCompletoFileCopia) Then
                 File.Delete(m_nomeFileDb)
                 File.Move(nomeCompletoFileCopia, m_nomeFileDb)
             End If
@@ -642,14 +644,16 @@ Public Class clsDataDB
 
             Dim message1 As String = ""
             Dim message2 As Integer = 0
+            Dim lastDroppedIndex As String = ""
             For Each dr In indexDefinitionDataTable.Rows()
                 message2 = message2 + 1
                 message1 = message1 & CStr(message2) & " TABLE_NAME: " & dr("TABLE_NAME").ToString() & " -- INDEX_NAME: " & dr("INDEX_NAME").ToString() & _
                           " -- COLUMN_NAME: " & dr("COLUMN_NAME").ToString() & " -- PRIMARY_KEY: " & dr("PRIMARY_KEY").ToString() & Environment.NewLine
 
-                If Not dr("PRIMARY_KEY") Then
-                    oleDbCommand1.CommandText = "DROP INDEX " & dr("COLUMN_NAME").ToString & " ON [" & dr("TABLE_NAME").ToString & "]"
+                If Not dr("PRIMARY_KEY") AndAlso dr("INDEX_NAME").ToString <> lastDroppedIndex Then
+                    oleDbCommand1.CommandText = "DROP INDEX " & dr("INDEX_NAME").ToString & " ON [" & dr("TABLE_NAME").ToString & "]"
                     oleDbCommand1.ExecuteNonQuery()
+                    lastDroppedIndex = dr("INDEX_NAME").ToString
                 End If
             Next
 
@@ -1030,6 +1034,7 @@ Public Class clsDataDB
             Return True
 
         Catch ex As Exception
+            mConnString.Close()
             Return False
         End Try
     End Function
@@ -1169,6 +1174,7 @@ Public Class clsDataDB
                 sqlCommand1.ExecuteNonQuery()
 
                 ConnessioneDatabase.Close()
+                pConnString.Close()
 
             End If
 
@@ -1252,7 +1258,7 @@ Public Class clsDataDB
             "[ANSCOSER],[ANSCOART],[ANFLESPR],[ANPERS01],[ANPERS02],[ANPERS03],[ANPERS04],[ANPERS05]," & _
             "[ANPERS06],[ANPERS07],[ANPERS08],[ANPERS09],[ANCONHOT],[ANFATT_A],[ANTELEF2]," & _
             "[ANOPEPRE],[ANMSGAPP],[ANCODAPP],[ANDTSC_A],[ANDTSC_B],[ANRIFERI],[ANNOMEAN]," & _
-            "[ANCOGNAN],[ANSCALIS],[ANDTSC_C],[ANOPZ_01],[ANOPZ_02] from " & QuoteName(pLocalDBName) & ".dbo." & QuoteName(pTableName) & " where [ANTIPCON]='C' AND [ANFLOBSO]='NO' AND ("
+            "[ANCOGNAN],[ANSCALIS],[ANDTSC_C],[ANOPZ_01],[ANOPZ_02] from " & QuoteName(pLocalDBName) & ".dbo." & QuoteName(pTableName) & " where [ANTIPCON]='C' AND [ANFLOBSO]='NO' AND (" & pSqlString & ")"
 
             'apro la connessione
             If ConnessioneDatabase.State = ConnectionState.Closed Then ConnessioneDatabase.Open()

@@ -93,10 +93,15 @@ Public Class clsFileIni
                         Else
                             'è un elemento del gruppo
                             Dim valori() As String
-                            valori = riga.Split("="c)
+                            valori = riga.Split(New Char() {"="c}, 2)
                             chiave = valori(0)
-                            valore = valori(1)
+                            ' a line without '=' (a comment) is kept as it is, with no value
+                            valore = If(valori.Length > 1, valori(1), Nothing)
 
+                            If gruppo Is Nothing Then
+                                gruppo = New clsGruppoIni("")
+                                Me.Add(gruppo)
+                            End If
                             gruppo.Add(New clsChiaveIni(chiave, valore))
                         End If
                     End If
@@ -107,7 +112,9 @@ Public Class clsFileIni
             End Using
 
         Catch ex As IndexOutOfRangeException
+            Clear()
         Catch ex As Exception
+            Clear()
         End Try
     End Sub
 
@@ -126,7 +133,7 @@ Public Class clsFileIni
             For Each gr In Me
                 sw.WriteLine(gr.Nome)
                 For Each ch In gr
-                    sw.WriteLine(ch.Nome & "=" & ch.Valore)
+                    sw.WriteLine(If(ch.Valore Is Nothing, ch.Nome, ch.Nome & "=" & ch.Valore))
                 Next
                 'linea vuota tra un gruppo e l'altro
                 sw.WriteLine("")

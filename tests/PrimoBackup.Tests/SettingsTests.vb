@@ -11,6 +11,8 @@ Public Class SettingsTests
     Public Sub Settings_dialog_saves_the_ftp_site_modes_and_extension_and_reads_them_back()
         Using p As New PrimoRoot()
             p.Configure()
+            Dim gen = Path.Combine(p.Root, "ParGen.cnf")
+            File.AppendAllText(gen, "; opzioni del programma" & vbCrLf & "[OPZIONI]" & vbCrLf & "MOD_DEMO=F" & vbCrLf)
             Dim f As New FrmParametri("Primo.mdb")
             PrimoRoot.Run(f, "FrmParametri_Load", f, EventArgs.Empty)
             Assert.Equal("primo", f.TxtFtpPsw.Text)
@@ -30,6 +32,9 @@ Public Class SettingsTests
             Assert.NotEqual("segreta", p.ParLocValue("SETTINGFTPPSW"))
             Assert.Equal("segreta", ClassCrypto.Decrypt(p.ParLocValue("SETTINGFTPPSW")))
             Assert.Equal("10", p.ParLocValue("SETTINGCURRENCYDAYS"))
+            ' the comment line and the settings after it are written back as they were
+            Assert.Contains("; opzioni del programma", File.ReadAllLines(gen))
+            Assert.Equal("F", p.ParGenValue("MOD_DEMO"))
 
             Dim g As New FrmParametri("Primo.mdb")
             PrimoRoot.Run(g, "FrmParametri_Load", g, EventArgs.Empty)

@@ -151,8 +151,8 @@ Public Class clsProtectXmlFile
                                 CryptoStreamMode.Read)
 
             ' Lettura stream
-            Dim sw As New StreamWriter(plainTextStream)
-            Dim sr As New StreamReader(cryptStream)
+            Dim sw As New StreamWriter(plainTextStream, New UnicodeEncoding(False, False))
+            Dim sr As New StreamReader(cryptStream, utfEncoder)
             sw.Write(sr.ReadToEnd)
             sw.Flush()
 

@@ -97,9 +97,6 @@ Public Class clsData
             mCmd.Dispose()
             mCmd = Nothing
 
-
-            mConnLocal.Close()
-
             Return mListRet
 
         Catch ex As OleDbException
@@ -157,9 +154,6 @@ Public Class clsData
             DatRead.Close()
             mCmd.Dispose()
             mCmd = Nothing
-
-
-            mConnLocalSql.Close()
 
             Return mListRet
 

@@ -46,7 +46,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub Host_check_accepts_the_ftp_site_only_with_its_login()
         Using p As New PrimoRoot()
-            ' a folder of the site: mono, as .NET, refuses the date request on an address ending in "/"
+            ' a folder of the site: mono refuses the date request on an address ending in "/"
             Dim site = p.StartFtp() & "Backup"
             Directory.CreateDirectory(Path.Combine(p.FtpDir, "Backup"))
             Assert.True(ClassCrypto.CheckFTPConnection(site, "primo", "primo"))

@@ -1,5 +1,6 @@
 using System.IO;
 using ConnectorFE.Setting;
+using ConnectorFE.SettingsINI;
 using IniParser;
 using Xunit;
 
@@ -17,8 +18,9 @@ namespace ConnectorFE.Tests
             File.Copy(Env.Src("002_ConnectorFE/src/ConnectorFE.config"), "ConnectorFE.config", true);
             try
             {
-                File.WriteAllText("ParConnect.cnf", "[TIMER]\n[AZIONE]\nCLOSE=F\n[PARAMETRI]\nENABLE_LOG=T\n[TEMP]\nPATH=\n");
+                File.WriteAllText("ParConnect.cnf", "[TIMER]\n[AZIONE]\nCLOSE=F\n[PARAMETRI]\nENABLE_LOG=T\n[TEMP]\nPATH=\nDEF_VAT=10\n");
                 Assert.True(Configuration.ReadSettings());
+                Assert.Equal("10", new IniSettingsManager().IniReader().TempAliqIva);
                 Assert.Equal("60 2 23:00:00 23:10:00", string.Join(" ", Ini("TIMER", "ALL"), Ini("TIMER", "BILLS"), Ini("PARAMETRI", "STOP_FROM"), Ini("PARAMETRI", "STOP_TO")));
 
                 // One timer present: neither is copied.

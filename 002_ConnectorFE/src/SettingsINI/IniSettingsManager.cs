@@ -100,8 +100,6 @@ namespace ConnectorFE.SettingsINI
 
                     }else { OutPutData.TempFilePath = ""; }
 
-                    keyDataCollection.RemoveAllKeys();
-
                     keyDataCollection = ini_data["TEMP"];
 
                     string strSetValor = "";
@@ -112,6 +110,7 @@ namespace ConnectorFE.SettingsINI
 
                     }
                     else { OutPutData.TempAliqIva = "22"; }
+                    keyDataCollection.RemoveAllKeys();
 
                     return OutPutData;
                 }

@@ -45,11 +45,16 @@ Public Class clsFileIni
                             Me.Add(obj_cls_GruppoIni)
                         Else
                             ' All the text after the first '=' becomes the value, so
-                            ' "a=b=c" gives value "b=c". A line without '=', or a key before any
-                            ' section, throws. The exception is swallowed and loading stops there.
+                            ' "a=b=c" gives value "b=c". A line without '=' (a comment) is kept
+                            ' as it is, with no value; a key before any section goes in a section
+                            ' with no name.
                             Dim occorrenze() As String = line.Split(New Char() {"="c}, 2)
                             nomeChiave = occorrenze(0)
-                            valoreChiave = occorrenze(1)
+                            valoreChiave = If(occorrenze.Length > 1, occorrenze(1), Nothing)
+                            If obj_cls_GruppoIni Is Nothing Then
+                                obj_cls_GruppoIni = New clsGruppoIni("")
+                                Me.Add(obj_cls_GruppoIni)
+                            End If
                             obj_cls_GruppoIni.Add(New clsChiaveIni(nomeChiave, valoreChiave))
                         End If
                     End If
@@ -74,7 +79,7 @@ Public Class clsFileIni
                     ' Nome is written as stored, brackets included. Commento is never written.
                     sr.WriteLine(item.Nome)
                     For Each ch As clsChiaveIni In item
-                        sr.WriteLine(ch.Nome & "=" & ch.Valore)
+                        sr.WriteLine(If(ch.Valore Is Nothing, ch.Nome, ch.Nome & "=" & ch.Valore))
                     Next
                     sr.WriteLine("") 'riga vuota
                 Next

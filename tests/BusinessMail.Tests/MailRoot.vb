@@ -37,7 +37,7 @@ Friend NotInheritable Class MailRoot
             INSERT INTO STARTFILSPE_CLI (FLCODICE, FLDESCRI, FLDAT_DA, FLDAT_AL, FLFRASQL) VALUES ('MILANO', 'Clienti di Milano', '2000-01-01 00:00:00', '2099-12-31 00:00:00',
               'SELECT  ANCODICE, ANDESCRI, ANDESCR2, AN_EMAIL FROM STARTCONTI WHERE ANTIPCON = ''C'' AND ANLOCALI = ''Milano'' ORDER BY ANDESCRI');
             INSERT INTO STARTFILSPE_CLI (FLCODICE, FLDESCRI, FLDAT_DA, FLDAT_AL, FLFRASQL) VALUES ('OLD', 'Scaduto', '2000-01-01 00:00:00', '2001-12-31 00:00:00', 'SELECT  ANCODICE FROM STARTCONTI');")
-        File.WriteAllText(Path.Combine(Root, "ParGen.cnf"), "[CONN_SQL]" & vbCrLf & "TYPE=0" & vbCrLf & "PATH_DB=" & Root & "\DB\Primo.mdb" & vbCrLf &
+        File.WriteAllText(Path.Combine(Root, "ParGen.cnf"), "; host settings" & vbCrLf & "[CONN_SQL]" & vbCrLf & "TYPE=0" & vbCrLf & "PATH_DB=" & Root & "\DB\Primo.mdb" & vbCrLf &
                           "[AZIENDA]" & vbCrLf & "CODICE_ULTIMA_USATA=START" & vbCrLf)
         Program.myParGenConfig = Root & "\ParGen.cnf"
 

@@ -284,12 +284,13 @@ namespace MailSender
             if (this.CConn == null || this.CConn.State != System.Data.ConnectionState.Open)
                 return bRet;
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
-            // Dates come from ToShortDateString, so their text format follows the current culture,
-            // for example dd/MM/yyyy under Italian settings.
-            string csCondizione = "( FLDDAT_DA >= \"" + System.DateTime.Now.ToShortDateString() + "\" ) AND ( FLDAT_AL <= " + System.DateTime.Now.ToShortDateString() + " )";
+            // Today's date is bound twice as a parameter, in the order of the "?" in the text.
+            string csCondizione = "( FLDAT_DA <= ? ) AND ( FLDAT_AL >= ? )";
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE " + csCondizione;
 
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
+            cSqlCommand.Parameters.AddWithValue("?", System.DateTime.Today);
+            cSqlCommand.Parameters.AddWithValue("?", System.DateTime.Today);
             try
             {
                 OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
@@ -303,14 +304,14 @@ namespace MailSender
                     CMSFilter cFilter = new CMSFilter();
 
                     /// aggiorno l'id del filtro 
-                    cFilter.CsId = CMSUtils.ValidateString(cSqlReader["FLDCODICE"]);
+                    cFilter.CsId = CMSUtils.ValidateString(cSqlReader["FLCODICE"]);
                     // aggiorno il nome del filtro 
-                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDDESCRI"]);
+                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDESCRI"]);
                     /// aggiorno la condizione del filtro 
                     cFilter.CsQuery = CMSUtils.ValidateString(cSqlReader["FLFRASQL"]);
 
                     /// aggiorno la validità del filtro 
-                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDDAT_DA"]);
+                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDAT_DA"]);
 
                     /// aggiorno la validità del filtro 
                     cFilter.DataA = CMSUtils.ValidateString(cSqlReader["FLDAT_AL"]);
@@ -348,10 +349,12 @@ namespace MailSender
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // Built as the negation of the GetValidListFilter condition: each comparison is
             // reversed and AND becomes OR.
-            string csCondizione = "( FLDDAT_DA < \"" + System.DateTime.Now.ToShortDateString() + "\" ) OR ( FLDAT_AL > " + System.DateTime.Now.ToShortDateString() + " )";
+            string csCondizione = "( FLDAT_DA > ? ) OR ( FLDAT_AL < ? )";
             string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE " + csCondizione;
 
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
+            cSqlCommand.Parameters.AddWithValue("?", System.DateTime.Today);
+            cSqlCommand.Parameters.AddWithValue("?", System.DateTime.Today);
             try
             {
                 OleDbDataReader cSqlReader = cSqlCommand.ExecuteReader();
@@ -363,14 +366,14 @@ namespace MailSender
                     CMSFilter cFilter = new CMSFilter();
 
                     /// aggiorno l'id del filtro 
-                    cFilter.CsId = CMSUtils.ValidateString(cSqlReader["FLDCODICE"]);
+                    cFilter.CsId = CMSUtils.ValidateString(cSqlReader["FLCODICE"]);
                     // aggiorno il nome del filtro 
-                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDDESCRI"]);
+                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDESCRI"]);
                     /// aggiorno la condizione del filtro 
                     cFilter.CsQuery = CMSUtils.ValidateString(cSqlReader["FLFRASQL"]);
 
                     /// aggiorno la validità del filtro 
-                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDDAT_DA"]);
+                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDAT_DA"]);
 
                     /// aggiorno la validità del filtro 
                     cFilter.DataA = CMSUtils.ValidateString(cSqlReader["FLDAT_AL"]);
@@ -414,7 +417,7 @@ namespace MailSender
 
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // The id is bound as a parameter rather than concatenated into the text.
-            string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLDCODICE = ?";
+            string csQuery = @"SELECT * FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLCODICE = ?";
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // OleDb binds "?" placeholders by position and ignores their names. The order of
             // AddWithValue calls must match the order of "?" in the text.
@@ -430,13 +433,13 @@ namespace MailSender
                 {
 
                     /// aggiorno l'id del filtro 
-                    cFilter.CsId =CMSUtils.ValidateString( cSqlReader["FLDCODICE"]);
+                    cFilter.CsId =CMSUtils.ValidateString( cSqlReader["FLCODICE"]);
                     // aggiorno il nome del filtro 
-                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDDESCRI"]);
+                    cFilter.CsFilterName = CMSUtils.ValidateString(cSqlReader["FLDESCRI"]);
                     /// aggiorno la condizione del filtro 
                     cFilter.CsQuery = CMSUtils.ValidateString(cSqlReader["FLFRASQL"]);
                     /// aggiorno la validità del filtro 
-                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDDAT_DA"]);
+                    cFilter.DataDa = CMSUtils.ValidateString(cSqlReader["FLDAT_DA"]);
 
                     /// aggiorno la validità del filtro 
                     cFilter.DataA = CMSUtils.ValidateString(cSqlReader["FLDAT_AL"]);
@@ -477,7 +480,7 @@ namespace MailSender
                 return bRet;
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // Parameters follow the SET list in order and end with the id for the WHERE clause.
-            string csQuery = @"Update " + cAzi.CsId + "FILSPE_CLI SET FLDDESCRI = ?, FLFRASQL = ?, FLDDAT_DA = ?, FLDAT_AL = ? WHERE FLDCODICE = ?";
+            string csQuery = @"Update " + cAzi.CsId + "FILSPE_CLI SET FLDESCRI = ?, FLFRASQL = ?, FLDAT_DA = ?, FLDAT_AL = ? WHERE FLCODICE = ?";
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // Null arguments are stored as empty strings.
             cSqlCommand.Parameters.AddWithValue("?", csNome ?? string.Empty);
@@ -526,8 +529,9 @@ namespace MailSender
             if (this.CConn == null || this.CConn.State != System.Data.ConnectionState.Open)
                 return bRet;
 
+            CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
             // Four placeholders, bound below in the same order as the column list.
-            string csQuery = @"Insert into FILTER ( FILTER_NAME, FILTER_QUERY,FLDDAT_DA,FLDAT_AL ) Values ( ?,?,?,? )";
+            string csQuery = @"Insert into " + cAzi.CsId + "FILSPE_CLI ( FLDESCRI, FLFRASQL,FLDAT_DA,FLDAT_AL ) Values ( ?,?,?,? )";
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             cSqlCommand.Parameters.AddWithValue("?", csName ?? string.Empty);
             cSqlCommand.Parameters.AddWithValue("?", csFilterContent ?? string.Empty);
@@ -568,7 +572,7 @@ namespace MailSender
             if (this.CConn == null || this.CConn.State != System.Data.ConnectionState.Open)
                 return bRet;
             CMSAzienda cAzi = App.CDocument.CAziendaCorrente;
-            string csQuery = @"DELETE FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLDCODICE = ?";
+            string csQuery = @"DELETE FROM " + cAzi.CsId + "FILSPE_CLI WHERE FLCODICE = ?";
             OleDbCommand cSqlCommand = new OleDbCommand(csQuery, this.CConn);
             // A null id is sent as an empty string, so it can match only rows with an empty code.
             cSqlCommand.Parameters.AddWithValue("?", csId ?? string.Empty);

@@ -88,6 +88,17 @@ namespace MailSender.Tests
                     Assert.Equal(new[] { "alfa@example.com", "forn@example.com" }, cList.Select(d => d.CsAddress));
                     Assert.True(cMngr.GetListDestinatariValidi(cFilters[1], ref cList));
                     Assert.Equal(2, cList.Count);
+
+                    // Only the filter whose range holds today is valid; a filter is read, changed, deleted and added by code.
+                    List<CMSFilter> cValid = null, cExpired = null;
+                    Assert.True(new CMSDbFilterMngr().GetValidListFilter(ref cValid) && new CMSDbFilterMngr().GetNotValidListFilter(ref cExpired));
+                    Assert.Equal(("MI|Milano", "OLD|Scaduto"), (string.Join(",", cValid.Select(f => f.CsId + "|" + f.CsFilterName)), string.Join(",", cExpired.Select(f => f.CsId + "|" + f.CsFilterName))));
+                    CMSFilter cOne = null;
+                    Assert.True(new CMSDbFilterMngr().UpdateFilterById("OLD", "Torino", "", "2020-01-01 00:00:00", "2099-12-31 00:00:00") && new CMSDbFilterMngr().GetFilterById("OLD", ref cOne));
+                    Assert.Equal("Torino|31/12/2099", cOne.CsFilterName + "|" + cOne.DataA);
+                    Assert.True(new CMSDbFilterMngr().DeleteFilterById("OLD") && new CMSDbFilterMngr().InsertFilter("Roma", "", "2020-01-01 00:00:00", "2099-12-31 00:00:00"));
+                    Assert.True(new CMSDbFilterMngr().GetListFilter(ref cFilters));
+                    Assert.Equal(new[] { "MI|Milano", "|Roma" }, cFilters.Select(f => f.CsId + "|" + f.CsFilterName));
                     cMngr.CloseConnection();
                     Assert.False(cMngr.GetListDestinatariValidi(null, ref cList));
                 }

@@ -39,6 +39,22 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub Scheduled_backup_runs_under_a_month_first_culture()
+        Using p As New PrimoRoot()
+            p.Configure("SETTINGLASTEXE=" & DateTime.Now.AddHours(-1).ToString(New Globalization.CultureInfo("en-US")))
+            Dim lang = Environment.GetEnvironmentVariable("LANG")
+            Environment.SetEnvironmentVariable("LANG", "en_US.UTF-8")
+            Try
+                p.StartProgram()
+            Finally
+                Environment.SetEnvironmentVariable("LANG", lang)
+            End Try
+            ' the form's load turns today into a date; the 13th to the 31st failed there under en-US
+            Assert.True(PrimoRoot.WaitFor(Function() p.ParLocValue("SETTINGLASTBACKUPFILE").Length > 0), p.Log())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Backup_keeps_only_the_newest_copies_in_the_destination()
         Using p As New PrimoRoot()
             p.Configure("SETTINGCOPIES=3")

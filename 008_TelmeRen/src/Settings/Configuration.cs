@@ -95,6 +95,9 @@ namespace TelmeRen.Settings
             config.StopFrom = ViewModelClass.Instance.StopFrom;
             config.StopTo = ViewModelClass.Instance.StopTo;
             config.DeleteCloseEv = ViewModelClass.Instance.DeletedCloseEventEnabled == true ? true : false;
+            // The screen has no log settings: the values in use are written back.
+            config.EnableLog = EnableWriteLog_Setting();
+            config.AddDayList = NumberDayListLog_Setting();
 
 
             // These next-sync and range values are refreshed before the save, so the screen

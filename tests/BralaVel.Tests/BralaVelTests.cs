@@ -53,6 +53,16 @@ namespace BralaVel.Tests
                 object[] cRow = cEnv.Local("SELECT tblInvii_csIdSms, tblInvii_csCell, tblInvii_nStato, tblInvii_csTestoSms, tblInvii_csNomeCampagna FROM tblInvii").Single();
                 Assert.Equal(new object[] { "S1", "C1|Mario Rossi|3331234567;", 2L, "Promemoria 'visita'", "Promemoria" }, cRow);
                 Assert.Empty(cEnv.Primo("SELECT * FROM SMS_CODA"));
+                // Once sent, the row loses its schedule: the grid shows it by its creation date.
+                ObservableCollection<CPTInvii> cListInvii = null;
+                Assert.Equal(eStato.SUCCESS, CPTInviiMngr.GetListInviiPendenti(CPTSuppDb.NMaxFallimenti, ref cListInvii));
+                Assert.True(cListInvii.Single().BPosticipato);
+                Assert.Equal(eStato.SUCCESS, CPTInviiMngr.UpdateStatoAsInviatoRealmente(cListInvii.Single()));
+                List<CPTInvii> cListGrid = null;
+                Assert.Equal(eStato.SUCCESS, CPTInviiMngr.GetListInvii(ref cListGrid));
+                Assert.False(cListGrid.Single().BPosticipato);
+                Assert.Equal(DateTime.MinValue, cListGrid.Single().CData);
+                Assert.Equal(cListGrid.Single().CsDataCompletaCreazione, cListGrid.Single().CsDataForDataGrid);
 
                 List<string> cEmailNotDeleted, cEmailNotInserted;
                 Assert.Equal(eStato.SUCCESS, App.g_cDbMngr.ImportEmail(out cEmailNotDeleted, out cEmailNotInserted));

@@ -380,7 +380,7 @@ namespace BralaVel.Class
         /// <returns>true se è un'invio programmato</returns>
         public bool IsInvioPosticipato()
         {
-            if (string.IsNullOrEmpty(CsOraInvio) && string.IsNullOrEmpty(CsDataInvio))
+            if (string.IsNullOrEmpty(CsOraInvioPrimo) && string.IsNullOrEmpty(CsDataInvio))
                 return false;
 
             return true;
@@ -482,7 +482,10 @@ namespace BralaVel.Class
             short nAnno, nMese, nGiorno, nOra, nMinuto, nSecondo;
             
             // CsDataInvio must hold at least eight digits: year at 0-3, month at 4-5, day at 6-7.
-            // Shorter or non-numeric text throws.
+            // Empty (a message no longer scheduled) gives DateTime.MinValue; shorter or
+            // non-numeric text throws.
+            if (string.IsNullOrEmpty(CsDataInvio))
+                return DateTime.MinValue;
             nAnno   = Convert.ToInt16(CsDataInvio.Substring(0, 4));
             nMese   = Convert.ToInt16(CsDataInvio.Substring(4, 2));
             nGiorno = Convert.ToInt16(CsDataInvio.Substring(6, 2));

@@ -367,6 +367,7 @@ namespace BralaVel.UserCtrl
                     {
                         int iIndex = m_cSmsGrid.SelectedIndex;
 
+                        eStato = Status.eStato.SUCCESS;
                         if (invio.EStatoInvio == CPTInvii.eStato.Inviato)
                            eStato = CPTInviiMngr.DeleteInvioSmsTrendByIdSms(invio.CsIdSMS);
 
@@ -590,6 +591,8 @@ namespace BralaVel.UserCtrl
             }
             catch (Exception ex)
             {
+                m_cProgressBarDelete.Visibility = Visibility.Hidden;
+                CustomControl.MessageBoxCst.ShowDlgException("BralaVel", ex);
                 throw ex;
             }
             return Status.eStato.SUCCESS;

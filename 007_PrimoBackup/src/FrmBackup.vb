@@ -2073,7 +2073,7 @@ Public Class FrmBackup
 
         ' Reloaded from disk after the INIWrite calls made by LoadDefaultParGen.
         INIParLoc.Carica()
-        Dim LastDateExe As Date = DateTime.Now.ToString
+        Dim LastDateExe As Date = DateTime.Now
 
         ' Display last Time Setting in Setting Local File ParLoc.Ini. 
         If INIParLoc.GetGruppoByName("[SETTING]").GetChiaveByNome("SETTINGLASTEXE").Valore.ToString.Length <> 0 Then

@@ -15,7 +15,7 @@ namespace ConnectorFE.Tests
     public class InvoiceJobsTests
     {
         const string Company = "INSERT INTO ANA_AZIENDE (AZCODAZI, AZRAGAZI, AZCODWEB, AZPIVAZI, AZNAZFIS, AZCODFISAZI, AZINDAZI, AZLOCAZI, AZCAPAZI, AZPROAZI, AZREGFIS, AZESIIVA, AZIMPBOL, AZMINBOL) " +
-            "VALUES ('START', 'Studio Test', '1001', '', 'IT', 'RSSMRA80A01F205X', 'Via A 1', 'Milano', '20100', 'MI', 'RF19', 'I', 2, 77.47);" +
+            "VALUES ('START', 'Studio \"Test\"', '1001', '', 'IT', 'RSSMRA80A01F205X', 'Via A 1', 'Milano', '20100', 'MI', 'RF19', 'I', 2, 77.47);" +
             "INSERT INTO STARTCONTI (ANTIPCON, ANCODICE, ANDESCRI, ANPARIVA, ANCODFIS, ANINDIRI, AN___CAP, ANLOCALI, ANPROVIN, ANCODSDI, ANFLESFE) VALUES ('C', 'C1', 'Rossi Srl', '09876543210', '09876543210', 'Via B 2', '10100', 'Torino', 'TO', 'ABC1234', 0);" +
             "INSERT INTO STARTCONTI (ANTIPCON, ANCODICE, ANNOMEAN, ANCOGNAN, ANCODFIS, ANINDIRI, AN___CAP, ANLOCALI, ANPROVIN, ANFLESFE) VALUES ('C', 'C2', 'Mario', 'Bianchi', 'BNCMRA80A01H501U', 'Via C 3', '00100', 'Roma', 'RM', 0);" +
             "INSERT INTO STARTTIP_DOC (TDTIPDOC, TDFLVEAC, TDCODMIN, TDFLFATE) VALUES ('FV', 'V', 'TD01', 1);" +
@@ -75,6 +75,7 @@ namespace ConnectorFE.Tests
                 Assert.Equal(new[] { "1", "2", "4", "5" }, docs.Select(d => (string)d["BillId"]));
                 var first = docs[0]["Doc"];
                 Assert.Null(first["FatturaElettronicaHeader"]["CedentePrestatore"]["DatiAnagrafici"]["IdFiscaleIVA"]);
+                Assert.Equal("Studio \"Test\"", (string)first["FatturaElettronicaHeader"]["CedentePrestatore"]["DatiAnagrafici"]["Anagrafica"]["Denominazione"]);
                 Assert.Equal(2, first["FatturaElettronicaBody"]["DatiPagamento"]["DettaglioPagamento"].Count());
                 var second = docs[1]["Doc"]["FatturaElettronicaBody"];
                 Assert.Null(second["DatiPagamento"]["DettaglioPagamento"]);

@@ -574,6 +574,10 @@ namespace ConnectorFE.DBManager
 
             {
                 jsonWriter.WriteStartObject();
+                // Each serial gets its own invoice object, so the flags start over.
+                _foundRiepilogo = false;
+                _foundTrasmittenteTel = false;
+                _foundPopulate = false;
 
                 //***********************
                 //**** FatturaElettronicaHeader ****//
@@ -698,7 +702,7 @@ namespace ConnectorFE.DBManager
                 {
                     jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("Denominazione");
-                    jsonWriter.WriteValue(pInvoiceHeader.CedentePrestatore.DatiAnagrafici_CedentePrestatore.Denominazione.Replace("\"", "\\\""));
+                    jsonWriter.WriteValue(pInvoiceHeader.CedentePrestatore.DatiAnagrafici_CedentePrestatore.Denominazione);
                     jsonWriter.WriteEndObject();
                 }
                 else
@@ -739,7 +743,7 @@ namespace ConnectorFE.DBManager
                 jsonWriter.WritePropertyName("Sede");
                 jsonWriter.WriteStartObject();
                 jsonWriter.WritePropertyName("Indirizzo");
-                jsonWriter.WriteValue(pInvoiceHeader.CedentePrestatore.Sede_CedentePrestatore.Indirizzo.Replace("\"", "\\\""));
+                jsonWriter.WriteValue(pInvoiceHeader.CedentePrestatore.Sede_CedentePrestatore.Indirizzo);
                 jsonWriter.WritePropertyName("CAP");
                 jsonWriter.WriteValue(pInvoiceHeader.CedentePrestatore.Sede_CedentePrestatore.CAP);
                 jsonWriter.WritePropertyName("Comune");
@@ -828,16 +832,16 @@ namespace ConnectorFE.DBManager
                 {
                     jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("Denominazione");
-                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Denominazione.Replace("\"", "\\\""));
+                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Denominazione);
                     jsonWriter.WriteEndObject();
                 }
                 else
                 {
                     jsonWriter.WriteStartObject();
                     jsonWriter.WritePropertyName("Nome");
-                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Nome.Replace("\"", "\\\""));
+                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Nome);
                     jsonWriter.WritePropertyName("Cognome");
-                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Cognome.Replace("\"", "\\\""));
+                    jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.Cognome);
                     jsonWriter.WriteEndObject();
                 }
 
@@ -847,7 +851,7 @@ namespace ConnectorFE.DBManager
                 jsonWriter.WritePropertyName("Sede");
                 jsonWriter.WriteStartObject();
                 jsonWriter.WritePropertyName("Indirizzo");
-                jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.CessionarioSede.Indirizzo.Replace("\"", "\\\""));
+                jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.CessionarioSede.Indirizzo);
                 jsonWriter.WritePropertyName("CAP");
                 jsonWriter.WriteValue(pInvoiceHeader.CessionarioCommittente.CessionarioSede.CAP);
                 jsonWriter.WritePropertyName("Comune");
@@ -1112,7 +1116,7 @@ namespace ConnectorFE.DBManager
                             jsonWriter.WritePropertyName("Anagrafica");
                             jsonWriter.WriteStartObject();
                             jsonWriter.WritePropertyName("Denominazione");
-                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Denominazione.Replace("\"", "\\\""));
+                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Denominazione);
                             jsonWriter.WriteEndObject();
                         }
                         else
@@ -1120,9 +1124,9 @@ namespace ConnectorFE.DBManager
                             jsonWriter.WritePropertyName("Anagrafica");
                             jsonWriter.WriteStartObject();
                             jsonWriter.WritePropertyName("Nome");
-                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Nome.Replace("\"", "\\\""));
+                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Nome);
                             jsonWriter.WritePropertyName("Cognome");
-                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Cognome.Replace("\"", "\\\""));
+                            jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Cognome);
                             jsonWriter.WriteEndObject();
                         }
 
@@ -1161,7 +1165,7 @@ namespace ConnectorFE.DBManager
                     // A null description is written as JSON null.
                     if (pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Descrizione != null)
                     {
-                        jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Descrizione.Replace("\"", "\\\""));
+                        jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Descrizione);
                     }
                     else { jsonWriter.WriteValue(pInvoiceBody.Body_DatiGenerali.DatiTrasporto.Descrizione); }
 
@@ -1231,6 +1235,8 @@ namespace ConnectorFE.DBManager
                 {
                     foreach (var Vet in pInvoiceBody.Body_DatiBeniServizi)
                     {
+                        // Each line writes its own discounts.
+                        _foundScontoMaggiorazioneDettLinee = false;
                         jsonWriter.WriteStartObject();
                         //***** NumeroLinea *****//
                         jsonWriter.WritePropertyName("NumeroLinea");
@@ -1254,7 +1260,7 @@ namespace ConnectorFE.DBManager
 
                         //***** Descrizione *****//
                         jsonWriter.WritePropertyName("Descrizione");
-                        jsonWriter.WriteValue(Vet.Descrizione.Replace("\"", "\\\""));
+                        jsonWriter.WriteValue(Vet.Descrizione);
 
                         jsonWriter.WritePropertyName("Quantita");
                         jsonWriter.WriteValue(Vet.Quantita.ToString("0.00").Replace(",", "."));
@@ -1333,7 +1339,7 @@ namespace ConnectorFE.DBManager
                         {
                             //***** RiferimentoAmministrazione *****//
                             jsonWriter.WritePropertyName("RiferimentoAmministrazione");
-                            jsonWriter.WriteValue(Vet.RiferimentoAmministrazione.Replace("\"", "\\\""));
+                            jsonWriter.WriteValue(Vet.RiferimentoAmministrazione);
                         }
 
                         //***** AltriDatiGestionali *****//
@@ -1447,7 +1453,7 @@ namespace ConnectorFE.DBManager
                             if (Dett.Beneficiario != null && Dett.Beneficiario.Length > 0)
                             {
                                 jsonWriter.WritePropertyName("Beneficiario");
-                                jsonWriter.WriteValue(Dett.Beneficiario.Replace("\"", "\\\""));
+                                jsonWriter.WriteValue(Dett.Beneficiario);
                             }
 
                             jsonWriter.WritePropertyName("ModalitaPagamento");
@@ -1482,13 +1488,13 @@ namespace ConnectorFE.DBManager
                             if (Dett.CognomeQuietanzante != null && Dett.CognomeQuietanzante.Length > 0)
                             {
                                 jsonWriter.WritePropertyName("CognomeQuietanzante");
-                                jsonWriter.WriteValue(Dett.CognomeQuietanzante.Replace("\"", "\\\""));
+                                jsonWriter.WriteValue(Dett.CognomeQuietanzante);
                             }
 
                             if (Dett.NomeQuietanzante != null && Dett.NomeQuietanzante.Length > 0)
                             {
                                 jsonWriter.WritePropertyName("NomeQuietanzante");
-                                jsonWriter.WriteValue(Dett.NomeQuietanzante.Replace("\"", "\\\""));
+                                jsonWriter.WriteValue(Dett.NomeQuietanzante);
                             }
 
                             if (Dett.CFQuietanzante != null && Dett.CFQuietanzante.Length > 0)
@@ -1500,13 +1506,13 @@ namespace ConnectorFE.DBManager
                             if (Dett.TitoloQuietanzante != null && Dett.TitoloQuietanzante.Length > 0)
                             {
                                 jsonWriter.WritePropertyName("TitoloQuietanzante");
-                                jsonWriter.WriteValue(Dett.TitoloQuietanzante.Replace("\"", "\\\""));
+                                jsonWriter.WriteValue(Dett.TitoloQuietanzante);
                             }
 
                             if (Dett.IstitutoFinanziario != null && Dett.IstitutoFinanziario.Length > 0)
                             {
                                 jsonWriter.WritePropertyName("IstitutoFinanziario");
-                                jsonWriter.WriteValue(Dett.IstitutoFinanziario.Replace("\"", "\\\""));
+                                jsonWriter.WriteValue(Dett.IstitutoFinanziario);
                             }
 
                             if (Dett.IBAN != null && Dett.IBAN.Length > 0)
@@ -1847,7 +1853,7 @@ namespace ConnectorFE.DBManager
                 if (pConnDb.State == ConnectionState.Closed) { pConnDb.Open(); }
                 LastSyncroDatetime = pDateSyncro;
 
-                SqlCommand cmdSelect = new SqlCommand(accessoDatabase.GetSQLQueryString(pDTName, lastAzienda, LastSyncroDatetime, "1", pSearchID, ""), pConnDb);
+                SqlCommand cmdSelect = new SqlCommand(accessoDatabase.GetSQLQueryString(pDTName, lastAzienda, LastSyncroDatetime, "1", pSearchID, pSearchStr), pConnDb);
 
                 using (SqlDataReader drDictionary = cmdSelect.ExecuteReader())
                 {

@@ -632,7 +632,7 @@ Public Class FrmBackup
 
                         ' VB's And binds tighter than Or, so the ElseIf below reads (changed And
                         ' Not onlyLocal) Or (Not onlyLocal And Not isNoChange). That branch copies
-                        ' the file for the upload but neither sets fileNameLastBackup nor adds a
+                        ' the file for the upload and records it as the last backup, but adds no
                         ' log line.
                         If existDatabaseChanged And (mCopyWebLocal Or mCopyOnlyLocal) Then
                             ' Copia file con stesso nome di DB di Origine e con pattern da ExtBackup e aggiungendo la data corrente. 
@@ -667,6 +667,7 @@ Public Class FrmBackup
                                 End If
 
                             End If
+                            fileNameLastBackup = newPathFileBackup
                         End If
 
                         Dim onlyOneCopy As Boolean = False
@@ -762,7 +763,7 @@ Public Class FrmBackup
                             ' The +1 keeps the new backup on top of the selected count, so "5
                             ' copie " keeps 6 files. With the schedule box not checked
                             ' NumberCopies stays "0", so only 1 matching file survives.
-                            If mCopyWebLocal Or mCopyOnlyLocal Then
+                            If mCopyWebLocal Or mCopyOnlyLocal Or File.Exists(newPathFileBackup) Then
                                 ' Storicizza File Backup (Base Path Destinazione) 
                                 Dim errStoricizza = StoricizzaFile(nomeFileDatabase, TxtDestinationPath.Text, (CInt(NumberCopies) + 1))
 
@@ -958,18 +959,17 @@ Public Class FrmBackup
 
                 End Try
 
-                ' Add Setting in file Ini Parametrico
-                SaveLocalSetting(fileNameLastBackup, True)
-
-                ' Riparte il controllo periodico
-                Timer1.Start()
-                ' The timers restart only inside the destination-folder check. If the folder is
-                ' missing they stay stopped, and neither the log nor SETTINGLASTEXE is updated.
-                TimerProcess.Start()
-                LblWaiting.Visible = False
-                Me.Refresh()
-
             End If
+
+            ' Add Setting in file Ini Parametrico. With the destination folder missing too, so the
+            ' next try waits for the next scheduled time.
+            SaveLocalSetting(fileNameLastBackup, True)
+
+            ' Riparte il controllo periodico
+            Timer1.Start()
+            TimerProcess.Start()
+            LblWaiting.Visible = False
+            Me.Refresh()
 
         End Try
 

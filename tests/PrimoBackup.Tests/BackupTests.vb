@@ -77,6 +77,8 @@ Public Class BackupTests
             p.Configure("SYNCROFTP=" & p.StartFtp(), "SYNCRO=1", "SETTINGCOPIES=3")
             For i = 1 To 4
                 File.WriteAllText(Path.Combine(p.FtpDir, "Primo_2020010" & i & "_10.00.00.bak"), "old")
+                File.WriteAllText(Path.Combine(p.BackupDir, "Primo_2020010" & i & "_10.00.00.bak"), "old")
+                File.SetLastWriteTime(Path.Combine(p.BackupDir, "Primo_2020010" & i & "_10.00.00.bak"), New DateTime(2020, 1, i))
             Next
             p.StartProgram()
             Assert.True(PrimoRoot.WaitFor(Function() p.Log().Contains("Sincronizzazione WEB")), p.Log())
@@ -86,6 +88,9 @@ Public Class BackupTests
             Assert.Equal(4, uploaded.Length)
             Assert.Equal("Primo_20200102_10.00.00.bak", uploaded(0))
             Assert.Equal(File.ReadAllBytes(p.Db), File.ReadAllBytes(Path.Combine(p.FtpDir, uploaded(3))))
+            ' the copy made for the upload is recorded and the local copies are kept to the same count
+            Assert.True(PrimoRoot.WaitFor(Function() p.ParLocValue("SETTINGLASTBACKUPFILE").EndsWith(uploaded(3))))
+            Assert.Equal(uploaded, Backups(p.BackupDir))
         End Using
     End Sub
 

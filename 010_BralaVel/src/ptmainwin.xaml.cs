@@ -656,6 +656,10 @@ namespace BralaVel
                 if (!CPTSupport.IsConnectedToInternet())
                     return eStato.NO_INTERNET_CONNECTION_FOUND;
 
+                // Only the figures that this run's steps produce count for the notification below.
+                CPTBalloonDetail cBallDetailPrec = m_cBallDetail;
+                CPTBalloonEmailDetail cBallEmailDetailPrec = m_cBallEmailDetail;
+
                 // SMS go out before e-mails. Only PRIMO_NOT_WORKING from the SMS step stops the
                 // run; any other SMS status, such as NO_CREDIT or INVALID_LOGIN, still lets the
                 // e-mail step run.
@@ -680,10 +684,10 @@ namespace BralaVel
                 string csBody = "Stai ricevendo questa email perché BRALAVEL non è riuscito ad inviare tutti gli SMS/le email processate.<br/><br/>Riepilogo dettagliato:<br/><b>SMS</b><br/>Processati: <b>@csProcessati$</b><br/>Inviati: <b>@csInviati$</b><br/>Falliti: <b>@csFalliti$</b><br/><br/><b>EMAIL</b><br/>Processate: <b>@csEmailProcessate$</b><br/>Inviate: <b>@csEmailInviate$</b><br/>Fallite: <b>@csEmailFallite$</b><br/><br/>Per ulteriore supporto contattare l'assistenza tecnica.<br/><br/>EXAMPLE<i>SOFT S.r.l.</i><br/>Via Esempio, 1 – 00000 Città<br/>Tel 000 0000000 - Fax 000 0000000<br/><a href=\"http://www.softhouse.example\">www.softhouse.example</a> – <a href=\"mailto:assistenza@softhouse.example\">assistenza@softhouse.example</a><br/>";
 
                 // m_cBallDetail and m_cBallEmailDetail hold the figures of the last run that
-                // reached its summary. Nothing here resets them, so a run that returned early
-                // leaves the earlier figures in place.
-                if ((m_cBallDetail != null && m_cBallDetail.NNumeroMessaggiFalliti > 0) ||
-                    (m_cBallEmailDetail != null && m_cBallEmailDetail.NNumeroEmailFalliti > 0))
+                // reached its summary. A step that returned early leaves the earlier figures in
+                // place, and those were already reported.
+                if ((m_cBallDetail != cBallDetailPrec && m_cBallDetail.NNumeroMessaggiFalliti > 0) ||
+                    (m_cBallEmailDetail != cBallEmailDetailPrec && m_cBallEmailDetail.NNumeroEmailFalliti > 0))
                 {
                     CPTAzienda cAzienda = App.g_cDoc.CAziendaCorrente;
                     string csDestinatari = cAzienda.CsEmail1 + ";" + cAzienda.CsEmail2;
@@ -697,14 +701,14 @@ namespace BralaVel
                         int nSmsInviati = 0;
                         int nSmsFalliti = 0;
 
-                        if (m_cBallEmailDetail != null)
+                        if (m_cBallEmailDetail != cBallEmailDetailPrec)
                         {
                             nEmailProcessate = m_cBallEmailDetail.NNumeroEmailProcessati;
                             nEmailInviate = m_cBallEmailDetail.NNumeroEmailInviati;
                             nEmailFallite = m_cBallEmailDetail.NNumeroEmailFalliti;
                         }
 
-                        if (m_cBallDetail != null)
+                        if (m_cBallDetail != cBallDetailPrec)
                         {
                             nSmsProcessati = m_cBallDetail.NNumeroMessaggiProcessati;
                             nSmsInviati = m_cBallDetail.NNumeroMessaggiInviati;
@@ -844,9 +848,9 @@ namespace BralaVel
 
                     List<MessageStatus> cListStatus = new List<MessageStatus>();
 
-                    // Once credit has run out in this batch, the remaining messages are marked as
-                    // failed for no credit without contacting the gateway.
-                    if (bNoCredito)
+                    // Once credit has run out for a company in this batch, its remaining messages
+                    // are marked as failed for no credit without contacting the gateway.
+                    if (bNoCredito && csIdAziendaCorrente == cInvio.CsIdAzienda)
                     {
                         CPTInviiMngr.UpdateStatoAsFallitoNoCred(cInvio);
                         nProcessati++;
@@ -865,6 +869,15 @@ namespace BralaVel
                     {
                         CPTAzienda cAzienda = null;
                         ePrimoStatus = CPTAziendaMngr.GetAziendaByIdPrimo(cInvio.CsIdAzienda, out cAzienda);
+                        // A company that can't be read counts as a failed attempt of the message.
+                        if (ePrimoStatus != eStato.SUCCESS)
+                        {
+                            nProcessati++;
+                            nFalliti++;
+                            CPTInviiMngr.UpdateTentativiFalliti(cInvio);
+                            cListInviiFalliti.Add(cInvio);
+                            continue;
+                        }
                         App.g_cDoc.CAziendaCorrente = cAzienda;
                         cSmsMngr = new CPTSmsServiceMngr(cAzienda.CsUser, cAzienda.CsPwd, SMSType.GOLD_PLUS);
                         if (!cSmsMngr.Login(ref cConnection))
@@ -883,10 +896,13 @@ namespace BralaVel
                     nCredito = App.g_cDoc.CAziendaCorrente.NCredito;
 
                     // Delete requests go to the gateway by SMS id and are not counted as
-                    // processed, sent or failed.
+                    // processed, sent or failed. One the gateway refuses is tried again, up to
+                    // the failed-attempt limit.
                     if (cInvio.IsDeleteMessage())
                     {
                         ePrimoStatus = CPTInviiMngr.DeleteInvioSmsTrendByIdSms(cInvio.CsIdSMS);
+                        if (ePrimoStatus != eStato.SUCCESS)
+                            CPTInviiMngr.UpdateTentativiFalliti(cInvio);
                         continue;
                     }
 
@@ -1023,7 +1039,6 @@ namespace BralaVel
                         CPTLogMngr.InsertLog(cLog.CsMsg, cInvioLog.NID, "S");
                 }
 
-                BIsWorkingOnSendSms = false;
                 App.g_cDbMngr.SignalBralaVelNotProcessing();
                 cDataFine = DateTime.Now;
                 m_cBallDetail = new CPTBalloonDetail(nDaProcessare, nProcessati, nInviati, nFalliti, cListInviiFalliti, cDataInizio, cDataFine);
@@ -1069,6 +1084,8 @@ namespace BralaVel
                     }
                 }
 
+                // The run stays busy through the detail dialog, whose nested loop runs the timers.
+                BIsWorkingOnSendSms = false;
                 SetStatoLibero();
             }
             catch (Exception ex)

@@ -185,7 +185,7 @@ namespace BralaVel.Tests
         public void ScheduledSmsIsCancelledAndCreditsFollowTheAccount()
         {
             using (new Gateway(GATEWAY))
-            using (new Env(Rows(0)))
+            using (var cEnv = new Env(Rows(0) + Sms("P1", "C1|Mario|3331111111;")))
             {
                 CPTTblComUnica cTbl = null;
                 Assert.Equal(eStato.SUCCESS, App.g_cDbMngr.ImportComUnica(ref cTbl));
@@ -208,6 +208,11 @@ namespace BralaVel.Tests
 
                 Assert.True(cSmsMngr.DelInvioPosticipato("P1"));
                 Assert.False(cSmsMngr.DelInvioPosticipato("P1"));
+                // The provider no longer holds it: the local row of that SMS stays.
+                List<string> cNotDeleted;
+                Assert.Equal(eStato.SUCCESS, App.g_cDbMngr.ImportCodaSmsPrimo(out cNotDeleted));
+                Assert.Equal(eStato.EX_SMS_TREND_ERROR_DELETING_SMS, CPTInviiMngr.DeleteInvioSmsTrendByIdSms("P1"));
+                Assert.Single(cEnv.Local("SELECT * FROM tblInvii"));
                 Assert.True(cSmsMngr.GetCreditiAzienda(cAzienda, ref nCrediti));
                 Assert.Equal(2, nCrediti);
 

@@ -879,11 +879,11 @@ namespace BralaVel.DbMngr
                 CPTSmsServiceMngr cSmsService = new CPTSmsServiceMngr(App.g_cDoc.CAziendaCorrente.CsUser, App.g_cDoc.CAziendaCorrente.CsPwd,
                     SMSType.GOLD_PLUS);
 
-                // A failed provider cancel is only logged. The local delete still runs and the
-                // method can return SUCCESS while the send is still scheduled at the provider.
+                // A failed provider cancel keeps the local rows, as the send may still go out.
                 if (!cSmsService.DelInvioPosticipato(csIdSms))
                 {
                     PTLogSupp.WriteLogInfo("Errore cancellazione dal service di un SMS posticipato");
+                    return Status.eStato.EX_SMS_TREND_ERROR_DELETING_SMS;
                 }
                 
 

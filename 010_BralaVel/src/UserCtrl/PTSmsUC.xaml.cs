@@ -205,7 +205,7 @@ namespace BralaVel.UserCtrl
                 {
                     String csCampagna = o.ToString();
                     listInvii = listInvii.Where(m => m.CsCampagna.CompareTo(csCampagna) == 0 &&
-                        ( m.CDataCreazione < cDataFineCreazione && m.CDataCreazione > cDataInizioCreazione));
+                        ( m.CDataCreazione < cFormattedDataFineCreazione && m.CDataCreazione > cDataInizioCreazione));
                 }
 
                 // ToList fixes the result as a List<CPTInvii>, which the PDF export reads back
@@ -720,8 +720,8 @@ namespace BralaVel.UserCtrl
         /// Exports the grid as displayed, reading values from the realized cells' TextBlocks, so
         /// GetCell may scroll the grid to realize each row. The header goes in row 1 while row 0 is
         /// processed, and data starts in row 2; 3 rows × 8 columns fill A1:H4. An empty grid writes
-        /// no header. Cells without a TextBlock, such as the details button column, export as empty
-        /// strings.
+        /// no header. Cells without a TextBlock, such as the details button column, and cells that
+        /// can't be realized export as empty strings.
         /// </summary>
         private void OnBtnXls()
         {
@@ -749,7 +749,7 @@ namespace BralaVel.UserCtrl
 
                         DataGridCell cell = GetCell((int)iRow, (int)iColumn);
  
-                        TextBlock tb = cell.Content as TextBlock;
+                        TextBlock tb = cell != null ? cell.Content as TextBlock : null;
                         String  cValue=String.Empty;
                         if (tb != null)
                             cValue = tb.Text;
@@ -817,6 +817,8 @@ namespace BralaVel.UserCtrl
             if (rowContainer != null)
             {
                 DataGridCellsPresenter presenter = GetVisualChild<DataGridCellsPresenter>(rowContainer);
+                if (presenter == null)
+                    return null;
 
                 // try to get the cell but it may possibly be virtualized
                 DataGridCell cell = (DataGridCell)presenter.ItemContainerGenerator.ContainerFromIndex(column);

@@ -1084,8 +1084,6 @@ namespace BralaVel
                     }
                 }
 
-                // The run stays busy through the detail dialog, whose nested loop runs the timers.
-                BIsWorkingOnSendSms = false;
                 SetStatoLibero();
             }
             catch (Exception ex)
@@ -1097,6 +1095,8 @@ namespace BralaVel
             }
             finally
             {
+                // Only here: the run stays busy through the detail dialog, whose nested loop runs
+                // the timers.
                 BIsWorkingOnSendSms = false;
                 App.g_cDbMngr.SignalBralaVelNotProcessing();
             }
